@@ -188,9 +188,9 @@ Public Class ctrlDecimal
 
     Event ValueChanged(ByVal Value As Decimal)
 
-    Private Sub NumericUpDown_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles NumericUpDown.Leave
+    Private Sub NumericUpDown_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles NumericUpDown.Validated
 
-        ' Raised on every leave or click, even when the value has not changed.
+        ' Raised on every leave that passed validation (reading Value before it would reset the text) or click, even when the value has not changed.
         RaiseEvent ValueChanged(NumericUpDown.Value)
 
     End Sub
