@@ -59,6 +59,116 @@ Friend Class clsMenu
     Private WithEvents PreviewCurrentProcedure As CommandBarEvents
     Private WithEvents ExportSelectedProjectItems As CommandBarEvents
 
+    ''' <summary>
+    ''' Fills m_Menu and builds from it the VS.NETcodePrint popup on the menu bar: Print, Preview
+    ''' and Export, each holding the scopes, then Custom Selection, Options, Register, Help and
+    ''' About. Returns True when the menu was built.
+    ''' </summary>
+    Public Function CreateMenu() As Boolean
+        Const PROC_NAME As String = "CreateMenu"
+        Dim sScopes() As String = {"Current Solution", "Current Project", "Current ProjectItem", "Current Namespace", "Current Class/Module", "Current Procedure", "Current Selection", "Selected Projects", "Selected Project Items", "Current Solution Details", "Current Project Details"}
+        Dim oLevels(3) As CommandBarControls
+        Dim oControl As CommandBarControl
+        Dim oEvents As CommandBarEvents
+        Dim lngLevel As Integer
+        Dim i As Integer
+
+        Try
+            g_objTrace.SetContext(COMPONENT_NAME, PROC_NAME)
+
+            ' Column 2 holds the parameter: Action_Scope for a scope item (as HandleMenuClick splits
+            ' it), the command's name for the others.
+            m_Rowcount = 0
+            AddMenuRow(1, "VS.NETcodePrint", "")
+            For Each sAction As String In New String() {"Print", "Preview", "Export"}
+                AddMenuRow(2, sAction, "")
+                For Each sScope As String In sScopes
+                    AddMenuRow(3, sScope, sAction & "_" & Replace(Replace(sScope, "/Module", ""), " ", ""))
+                Next
+            Next
+            For Each sCommand As String In New String() {"Custom Selection", "Options", "Register", "Help", "About"}
+                AddMenuRow(2, sCommand, Replace(sCommand, " ", ""))
+            Next
+
+            ' A row followed by a deeper one is a popup holding the rows below it.
+            oLevels(1) = CType(g_objDTE.CommandBars, CommandBars).Item(1).Controls
+            For i = 0 To m_Rowcount - 1
+                lngLevel = CInt(m_Menu(i, 0))
+                If CInt(m_Menu(i + 1, 0)) > lngLevel Then
+                    oControl = oLevels(lngLevel).Add(MsoControlType.msoControlPopup)
+                    oLevels(lngLevel + 1) = CType(oControl, CommandBarPopup).Controls
+                Else
+                    oControl = oLevels(lngLevel).Add(MsoControlType.msoControlButton)
+                    oControl.Parameter = CStr(m_Menu(i, 2))
+                    oEvents = CType(g_objDTE.Events.CommandBarEvents(oControl), CommandBarEvents)
+                    SetCommandEvents(Replace(oControl.Parameter, "_", ""), oEvents)
+                    ' Scope items run through HandleMenuClick; the other five have Handles clauses.
+                    If InStr(oControl.Parameter, "_") > 0 Then
+                        AddHandler oEvents.Click, AddressOf HandleMenuClick
+                    End If
+                End If
+                oControl.Caption = CStr(m_Menu(i, 1))
+            Next
+            CreateMenu = True
+
+        Catch ex As Exception
+            ShowError(ex, Nothing)
+            CreateMenu = False
+
+        End Try
+    End Function
+
+    Private Sub AddMenuRow(ByVal lngLevel As Integer, ByVal sCaption As String, ByVal sParameter As String)
+        m_Menu(m_Rowcount, 0) = lngLevel
+        m_Menu(m_Rowcount, 1) = sCaption
+        m_Menu(m_Rowcount, 2) = sParameter
+        m_Rowcount += 1
+    End Sub
+
+    ''' <summary>Stores a command source in the WithEvents field of that name.</summary>
+    Private Sub SetCommandEvents(ByVal sName As String, ByVal oEvents As CommandBarEvents)
+        Select Case sName
+            Case "PrintCurrentSolution" : PrintCurrentSolution = oEvents
+            Case "PrintCurrentProject" : PrintCurrentProject = oEvents
+            Case "PrintCurrentProjectItem" : PrintCurrentProjectItem = oEvents
+            Case "PrintCurrentNamespace" : PrintCurrentNamespace = oEvents
+            Case "PrintCurrentClass" : PrintCurrentClass = oEvents
+            Case "PrintCurrentProcedure" : PrintCurrentProcedure = oEvents
+            Case "PrintCurrentSelection" : PrintCurrentSelection = oEvents
+            Case "PrintSelectedProjects" : PrintSelectedProjects = oEvents
+            Case "PrintSelectedProjectItems" : PrintSelectedProjectItems = oEvents
+            Case "PrintCurrentSolutionDetails" : PrintCurrentSolutionDetails = oEvents
+            Case "PrintCurrentProjectDetails" : PrintCurrentProjectDetails = oEvents
+            Case "PreviewCurrentSolution" : PreviewCurrentSolution = oEvents
+            Case "PreviewCurrentProject" : PreviewCurrentProject = oEvents
+            Case "PreviewCurrentProjectItem" : PreviewCurrentProjectItem = oEvents
+            Case "PreviewCurrentNamespace" : PreviewCurrentNamespace = oEvents
+            Case "PreviewCurrentClass" : PreviewCurrentClass = oEvents
+            Case "PreviewCurrentProcedure" : PreviewCurrentProcedure = oEvents
+            Case "PreviewCurrentSelection" : PreviewCurrentSelection = oEvents
+            Case "PreviewSelectedProjects" : PreviewSelectedProjects = oEvents
+            Case "PreviewSelectedProjectItems" : PreviewSelectedProjectItems = oEvents
+            Case "PreviewCurrentSolutionDetails" : PreviewCurrentSolutionDetails = oEvents
+            Case "PreviewCurrentProjectDetails" : PreviewCurrentProjectDetails = oEvents
+            Case "ExportCurrentSolution" : ExportCurrentSolution = oEvents
+            Case "ExportCurrentProject" : ExportCurrentProject = oEvents
+            Case "ExportCurrentProjectItem" : ExportCurrentProjectItem = oEvents
+            Case "ExportCurrentNamespace" : ExportCurrentNamespace = oEvents
+            Case "ExportCurrentClass" : ExportCurrentClass = oEvents
+            Case "ExportCurrentProcedure" : ExportCurrentProcedure = oEvents
+            Case "ExportCurrentSelection" : ExportCurrentSelection = oEvents
+            Case "ExportSelectedProjects" : ExportSelectedProjects = oEvents
+            Case "ExportSelectedProjectItems" : ExportSelectedProjectItems = oEvents
+            Case "ExportCurrentSolutionDetails" : ExportCurrentSolutionDetails = oEvents
+            Case "ExportCurrentProjectDetails" : ExportCurrentProjectDetails = oEvents
+            Case "CustomSelection" : CustomSelection = oEvents
+            Case "Options" : Options = oEvents
+            Case "Register" : Register = oEvents
+            Case "Help" : Help = oEvents
+            Case "About" : About = oEvents
+        End Select
+    End Sub
+
     Public Sub DeleteMenu()
         Const PROC_NAME As String = "DeleteMenu"
         Dim i As Integer

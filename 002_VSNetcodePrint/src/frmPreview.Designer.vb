@@ -102,6 +102,8 @@ Partial Class frmPreview
 		Me.lPage = New System.Windows.Forms.Label
 		Me.txtMember = New System.Windows.Forms.TextBox
 		Me.cmdClose = New System.Windows.Forms.Button
+		Me.cmdPrint = New System.Windows.Forms.Button
+		Me.cmdActualPage = New System.Windows.Forms.Button
 		Me.pbrIndex = New System.Windows.Forms.ProgressBar
 		Me.pnlButtons.SuspendLayout()
 		CType(Me.picWaterMark, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -122,7 +124,9 @@ Partial Class frmPreview
 		Me.pnlButtons.Controls.Add(Me.cmdFullPage)
 		Me.pnlButtons.Controls.Add(Me.cmdTwoPages)
 		Me.pnlButtons.Controls.Add(Me.picWaterMark)
-		Me.pnlButtons.Controls.Add(Me.vsPrinter)
+		Me.pnlButtons.Controls.Add(Me.cmdActualPage)
+		Me.pnlButtons.Controls.Add(Me.cmdPrint)
+		Me.pnlButtons.Controls.Add(Me.cmdClose)
 		Me.pnlButtons.Controls.Add(Me.cmbZoomMode)
 		Me.pnlButtons.Controls.Add(Me.cmdZoom)
 		Me.pnlButtons.Controls.Add(Me.cmdPageNext)
@@ -179,7 +183,7 @@ Partial Class frmPreview
 		'vsPrinter
 		'
 		Me.vsPrinter.Enabled = True
-		Me.vsPrinter.Location = New System.Drawing.Point(538, 48)
+		Me.vsPrinter.Dock = System.Windows.Forms.DockStyle.Fill
 		Me.vsPrinter.OcxState = CType(resources.GetObject("vsPrinter.OcxState"), System.Windows.Forms.AxHost.State)
 		Me.vsPrinter.Size = New System.Drawing.Size(111, 39)
 		Me.vsPrinter.TabIndex = 16
@@ -601,11 +605,21 @@ Partial Class frmPreview
 		'cmdClose
 		'
 		Me.cmdClose.DialogResult = System.Windows.Forms.DialogResult.Cancel
-		Me.cmdClose.Location = New System.Drawing.Point(0, 0)
+		Me.cmdClose.Location = New System.Drawing.Point(588, 13)
 		Me.cmdClose.Name = "cmdClose"
 		Me.cmdClose.Size = New System.Drawing.Size(50, 18)
 		Me.cmdClose.TabIndex = 9
 		Me.cmdClose.Text = "&Close"
+		Me.cmdPrint.Location = New System.Drawing.Point(530, 13)
+		Me.cmdPrint.Name = "cmdPrint"
+		Me.cmdPrint.Size = New System.Drawing.Size(50, 18)
+		Me.cmdPrint.TabIndex = 10
+		Me.cmdPrint.Text = "&Print"
+		Me.cmdActualPage.Image = CType(resources.GetObject("cmdActualPage.Image"), System.Drawing.Image)
+		Me.cmdActualPage.Location = New System.Drawing.Point(165, 9)
+		Me.cmdActualPage.Name = "cmdActualPage"
+		Me.cmdActualPage.Size = New System.Drawing.Size(32, 26)
+		Me.cmdActualPage.TabIndex = 7
 		'
 		'pbrIndex
 		'
@@ -622,6 +636,7 @@ Partial Class frmPreview
 		Me.AutoScaleBaseSize = New System.Drawing.Size(5, 14)
 		Me.BackColor = System.Drawing.SystemColors.Window
 		Me.ClientSize = New System.Drawing.Size(648, 463)
+		Me.Controls.Add(Me.vsPrinter)
 		Me.Controls.Add(Me.pnlToolbar)
 		Me.Controls.Add(Me.pnlButtons)
 		Me.Cursor = System.Windows.Forms.Cursors.Default
