@@ -144,7 +144,6 @@ Partial Class frmPreview
 		'
 		Me.cmdFullPage.BackColor = System.Drawing.SystemColors.Control
 		Me.cmdFullPage.Cursor = System.Windows.Forms.Cursors.Default
-		Me.cmdFullPage.Enabled = False
 		Me.cmdFullPage.Font = New System.Drawing.Font("Arial", 8.0!, CType((System.Drawing.FontStyle.Bold Or System.Drawing.FontStyle.Italic), System.Drawing.FontStyle), System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 		Me.cmdFullPage.ForeColor = System.Drawing.SystemColors.ControlText
 		Me.cmdFullPage.Image = CType(resources.GetObject("cmdFullPage.Image"), System.Drawing.Image)
@@ -159,7 +158,6 @@ Partial Class frmPreview
 		'
 		Me.cmdTwoPages.BackColor = System.Drawing.SystemColors.Control
 		Me.cmdTwoPages.Cursor = System.Windows.Forms.Cursors.Default
-		Me.cmdTwoPages.Enabled = False
 		Me.cmdTwoPages.Font = New System.Drawing.Font("Arial", 8.0!, CType((System.Drawing.FontStyle.Bold Or System.Drawing.FontStyle.Italic), System.Drawing.FontStyle), System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 		Me.cmdTwoPages.ForeColor = System.Drawing.SystemColors.ControlText
 		Me.cmdTwoPages.Image = CType(resources.GetObject("cmdTwoPages.Image"), System.Drawing.Image)

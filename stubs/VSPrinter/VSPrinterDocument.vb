@@ -75,7 +75,11 @@ Namespace AxVSPrinter7Lib
             Dim sKey As String = sName & "|" & sngSize & "|" & CInt(iStyle)
             Dim oFont As Font = Nothing
             If Not m_colFonts.TryGetValue(sKey, oFont) Then
-                oFont = New Font(FamilyFor(sName), Math.Max(sngSize, 1) * 20, iStyle, GraphicsUnit.Pixel)
+                Try
+                    oFont = New Font(FamilyFor(sName), Math.Max(sngSize, 1) * 20, iStyle, GraphicsUnit.Pixel)
+                Catch ex As ArgumentException
+                    oFont = New Font(FontFamily.GenericSansSerif, Math.Max(sngSize, 1) * 20, iStyle, GraphicsUnit.Pixel)
+                End Try
                 m_colFonts(sKey) = oFont
             End If
             Return oFont
@@ -145,10 +149,9 @@ Namespace AxVSPrinter7Lib
             If iFormat = 4 Then
                 File.WriteAllText(sFile, ExportRtf(oDoc), Encoding.ASCII)
             ElseIf iFormat = 2 Or iFormat = 3 Then
-                sBase = Path.Combine(Path.GetDirectoryName(Path.GetFullPath(sFile)), Path.GetFileNameWithoutExtension(sFile))
-                sExt = Path.GetExtension(sFile)
+                sExt = Path.GetExtension(sFile) : sBase = sFile.Substring(0, sFile.Length - sExt.Length)
                 For lngPage = 1 To oDoc.Pages.Count
-                    Dim colLinks As List(Of String) = (New List(Of Integer) From {1, Math.Max(1, lngPage - 1), Math.Min(oDoc.Pages.Count, lngPage + 1), oDoc.Pages.Count}).ConvertAll(Function(n) " href=""" & Path.GetFileName(sBase) & n & sExt & """")
+                    Dim colLinks As List(Of String) = (New List(Of Integer) From {1, Math.Max(1, lngPage - 1), Math.Min(oDoc.Pages.Count, lngPage + 1), oDoc.Pages.Count}).ConvertAll(Function(n) " href=""" & sBase.Substring(sBase.LastIndexOfAny({"/"c, "\"c}) + 1) & n & sExt & """")
                     File.WriteAllText(sBase & lngPage & sExt, HtmlHead(sFile) & NavBar(sNavTop, colLinks, lngPage, oDoc.Pages.Count) & _
                         HtmlPage(oDoc.Pages(lngPage - 1), fPositioned) & NavBar(sNavBottom, colLinks, lngPage, oDoc.Pages.Count) & "</body></html>", Encoding.UTF8)
                 Next
