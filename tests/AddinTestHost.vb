@@ -1,0 +1,129 @@
+''' <summary>
+''' One Visual Studio stand-in for the whole run, over a copy of the sample solution, with the add-in
+''' loaded from its own folder and connected, as the host does at its start. Modal dialogs are closed
+''' as a user would: by the test's own handler when it has one, else with OK.
+''' </summary>
+Friend Module AddinTestHost
+
+    Friend ReadOnly AddinFolder As String = Path.GetDirectoryName(GetType(Connect).Assembly.Location)
+    Friend ReadOnly RepoFolder As String = Path.GetFullPath(Path.Combine(AddinFolder, "../../../.."))
+    Friend ReadOnly OptionsFile As String = Path.Combine(AddinFolder, "config/options.xml")
+
+    ''' <summary>The text of each dialog met, in order: its type name, caption and control texts.</summary>
+    Friend DialogsSeen As New List(Of String)
+    ''' <summary>A test's own answer to a dialog; returns False to leave the dialog to the default OK.</summary>
+    Friend DialogHandler As Func(Of Form, Boolean)
+
+    Private m_frmHost As VSHost.frmHost
+    Private m_sSolutionFolder As String
+    Private WithEvents m_tmrDialogs As Timer
+    Private m_colAnswered As New List(Of Form)
+
+    ''' <summary>A fresh copy of the sample solution (Sample.vbproj, Inventory.vb, Program.vb, Reports.vb).</summary>
+    Friend Function CopySample() As String
+        Dim sFolder As String = Path.Combine(Path.GetTempPath(), "VSNETcodePrintTests", Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sFolder)
+        For Each sFile As String In Directory.GetFiles(Path.Combine(RepoFolder, "stubs/VSHost/Sample"))
+            File.Copy(sFile, Path.Combine(sFolder, Path.GetFileName(sFile)))
+        Next
+        Return sFolder
+    End Function
+
+    ''' <summary>Puts the shipped options back beside the add-in.</summary>
+    Friend Sub RestoreOptions()
+        File.Copy(Path.Combine(RepoFolder, "002_VSNetcodePrint/src/config/options.xml"), OptionsFile, True)
+    End Sub
+
+    ''' <summary>The host with the add-in connected; started on first use.</summary>
+    Friend Function Host() As VSHost.frmHost
+        If m_frmHost Is Nothing Then
+            RestoreOptions()
+            m_frmHost = StartHost(CopySample())
+            m_frmHost.Connect()
+            Application.DoEvents()
+        End If
+        Return m_frmHost
+    End Function
+
+    ''' <summary>Shows a new host over the folder and loads the add-in into it, unconnected.</summary>
+    Friend Function StartHost(ByVal sFolder As String) As VSHost.frmHost
+        Dim frmHost As New VSHost.frmHost(sFolder)
+        m_sSolutionFolder = sFolder
+        frmHost.Show()
+        frmHost.LoadAddIn(Path.Combine(AddinFolder, "VSNETcodePrint.dll"))
+        If m_tmrDialogs Is Nothing Then
+            m_tmrDialogs = New Timer With {.Interval = 100}
+            m_tmrDialogs.Start()
+        End If
+        Return frmHost
+    End Function
+
+    Friend ReadOnly Property SolutionFolder As String
+        Get
+            Host()
+            Return m_sSolutionFolder
+        End Get
+    End Property
+
+    ''' <summary>Opens a sample file in the host's editor with the caret on the first line holding the text.</summary>
+    Friend Sub OpenAt(ByVal sFile As String, Optional ByVal sLineText As String = Nothing)
+        Host().OpenFile(sFile)
+        If sLineText IsNot Nothing Then
+            Dim aLines() As String = File.ReadAllLines(Path.Combine(SolutionFolder, sFile))
+            Dim lngLine As Integer = Array.FindIndex(aLines, Function(s) s.Contains(sLineText)) + 1
+            Host().SetSelection(lngLine, 5, lngLine, 5)
+        End If
+    End Sub
+
+    ''' <summary>Runs one output through the add-in and returns the printer control that holds the document.</summary>
+    Friend Function Output(ByVal otType As enOutputType, ByVal pwWhat As enPrintWhat) As AxVSPrinter7Lib.AxVSPrinter
+        ClosePreviews()
+        DialogsSeen.Clear()
+        g_objOptions.PrintWhat = pwWhat
+        g_objCodeProcessor.OutputSourceCode(otType, Nothing)
+        Application.DoEvents()
+        Return g_vsPrinter
+    End Function
+
+    ''' <summary>True when the text was written on some page of the document.</summary>
+    Friend Function Holds(ByVal oPrinter As AxVSPrinter7Lib.AxVSPrinter, ByVal sText As String) As Boolean
+        Return oPrinter.FindText(sText, False, 1, oPrinter.PageCount, 0) > 0
+    End Function
+
+    Friend Sub ClosePreviews()
+        For Each oForm As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
+            If TypeOf oForm Is frmPreview Then oForm.Close()
+        Next
+        DialogHandler = Nothing
+    End Sub
+
+    Private Sub m_tmrDialogs_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_tmrDialogs.Tick
+        m_colAnswered.RemoveAll(Function(oForm) Not oForm.Visible)
+        For Each oForm As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
+            If oForm.Modal AndAlso oForm.Visible AndAlso Not m_colAnswered.Contains(oForm) Then
+                m_colAnswered.Add(oForm)
+                DialogsSeen.Add(oForm.GetType().Name & ": " & oForm.Text & ": " & AllText(oForm))
+                If DialogHandler Is Nothing OrElse Not DialogHandler(oForm) Then
+                    If oForm.AcceptButton IsNot Nothing Then
+                        oForm.AcceptButton.PerformClick()
+                    Else
+                        oForm.DialogResult = DialogResult.OK
+                    End If
+                End If
+            End If
+        Next
+    End Sub
+
+    Friend Function AllText(ByVal oControl As Control) As String
+        Dim sText As String = ""
+        For Each oChild As Control In oControl.Controls
+            sText &= oChild.Text & " " & AllText(oChild)
+        Next
+        Return sText
+    End Function
+
+    ''' <summary>The dialogs met that contain the text.</summary>
+    Friend Function Seen(ByVal sText As String) As Boolean
+        Return DialogsSeen.Exists(Function(s) s.IndexOf(sText, StringComparison.OrdinalIgnoreCase) >= 0)
+    End Function
+End Module

@@ -1,0 +1,37 @@
+Imports Microsoft.Office.Core
+
+''' <summary>Connect, disconnect and the command target, through the Visual Studio stand-in.</summary>
+Public Class ConnectTests
+
+    Private Function AddinMenu() As CommandBarPopup
+        Return CType(CType(Host().DTE.CommandBars, CommandBars).Item(1).Controls.Item("VS.NETcodePrint"), CommandBarPopup)
+    End Function
+
+    <Fact>
+    Public Sub ConnectLoadsOptionsAndKeywordsAndBuildsToolbarMenuAndHiddenToolWindow()
+        Host()
+        Assert.True(g_Initialised)
+        Assert.False(g_Registered)
+        Dim aCaptions = Enumerable.Range(1, 7).Select(Function(i) g_oToolbar.Controls.Item(i)).Select(Function(c) If(c.Caption = "", c.TooltipText, c.Caption)).ToArray()
+        Assert.Equal(New String() {"Options", "Print What?", "Print", "Preview", "Export", "Help", "Register"}, aCaptions)
+        Dim oMenu As CommandBarPopup = AddinMenu()
+        Assert.Equal(New String() {"Print", "Preview", "Export", "Custom Selection", "Options", "Register", "Help", "About"}, Enumerable.Range(1, 8).Select(Function(i) oMenu.Controls.Item(i).Caption).ToArray())
+        Assert.Equal("Preview_CurrentClass", CType(oMenu.Controls.Item("Preview"), CommandBarPopup).Controls.Item("Current Class/Module").Parameter)
+        Assert.False(g_wndCustomSelection.Visible)
+        Assert.IsType(Of CustomSelection)(g_objCustomSelection)
+    End Sub
+
+    <Fact>
+    Public Sub QueryStatusAndExecAnswerOnlyTheAddinCommand()
+        Dim oConnect As EnvDTE.IDTCommandTarget = CType(Host().AddIn.Object, EnvDTE.IDTCommandTarget)
+        Dim iStatus As EnvDTE.vsCommandStatus, oText As Object = Nothing, bHandled As Boolean
+        oConnect.QueryStatus("vsnetcodeprint.connect.VSNETcodePrint", EnvDTE.vsCommandStatusTextWanted.vsCommandStatusTextWantedNone, iStatus, oText)
+        Assert.Equal(EnvDTE.vsCommandStatus.vsCommandStatusSupported Or EnvDTE.vsCommandStatus.vsCommandStatusEnabled, iStatus)
+        oConnect.QueryStatus("Other.Command", EnvDTE.vsCommandStatusTextWanted.vsCommandStatusTextWantedNone, iStatus, oText)
+        Assert.Equal(EnvDTE.vsCommandStatus.vsCommandStatusUnsupported, iStatus)
+        oConnect.Exec("VSNETcodePrint.Connect.VSNETcodePrint", EnvDTE.vsCommandExecOption.vsCommandExecOptionDoDefault, Nothing, Nothing, bHandled)
+        Assert.True(bHandled)
+        oConnect.Exec("VSNETcodePrint.Connect.VSNETcodePrint", EnvDTE.vsCommandExecOption.vsCommandExecOptionPromptUser, Nothing, Nothing, bHandled)
+        Assert.False(bHandled)
+    End Sub
+End Class
