@@ -114,6 +114,31 @@ Friend Module AddinTestHost
         Next
     End Sub
 
+    ''' <summary>Clicks an item of the VS.NETcodePrint menu, as a user would, e.g. ClickMenu("Preview", "Current Class/Module").</summary>
+    Friend Sub ClickMenu(ByVal ParamArray aPath() As String)
+        Dim oItem As ToolStripMenuItem = CType(Host().MainMenuStrip.Items.Cast(Of ToolStripItem)().First(Function(o) o.Text = "VS.NETcodePrint"), ToolStripMenuItem)
+        For Each sCaption As String In aPath
+            oItem = oItem.DropDownItems.OfType(Of ToolStripMenuItem)().First(Function(o) o.Text.Replace("&", "") = sCaption)
+        Next
+        oItem.PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>The item of the add-in's toolbar with that text or tool tip (a button, or the Print What? combo).</summary>
+    Friend Function ToolbarItem(ByVal sCaption As String) As ToolStripItem
+        Dim oStrip As ToolStrip = AllControls(Host()).OfType(Of ToolStrip)().First(Function(o) o.Name = "VS.NetcodePrint")
+        Return oStrip.Items.Cast(Of ToolStripItem)().First(Function(o) o.Text = sCaption OrElse o.ToolTipText = sCaption)
+    End Function
+
+    Private Function AllControls(ByVal oControl As Control) As List(Of Control)
+        Dim colAll As New List(Of Control)
+        For Each oChild As Control In oControl.Controls
+            colAll.Add(oChild)
+            colAll.AddRange(AllControls(oChild))
+        Next
+        Return colAll
+    End Function
+
     Friend Function AllText(ByVal oControl As Control) As String
         Dim sText As String = ""
         For Each oChild As Control In oControl.Controls

@@ -10,4 +10,26 @@ Public Class PreviewTests
         Assert.False(Holds(oPrinter, "m_lngQuantity"))
         Assert.True(Application.OpenForms.OfType(Of frmPreview)().Single().Visible)
     End Sub
+
+    <Fact>
+    Public Sub MenuItemPreviewsTheClassAtTheCaret()
+        OpenAt("Inventory.vb", "Return m_colItems.Count")
+        ClosePreviews()
+        ClickMenu("Preview", "Current Class/Module")
+        Assert.Equal(enPrintWhat.pwCurrentClass, g_objOptions.PrintWhat)
+        Assert.True(Holds(g_vsPrinter, "TotalValue"))
+        Assert.False(Holds(g_vsPrinter, "PriceWithTax"))
+    End Sub
+
+    <Fact>
+    Public Sub PrintWhatComboChoosesTheScopeOfTheToolbarPreview()
+        OpenAt("Program.vb", "oWarehouse.Take")
+        ClosePreviews()
+        CType(ToolbarItem("Print What?"), ToolStripComboBox).SelectedItem = "Current Project"
+        Assert.Equal(enPrintWhat.pwCurrentProject, g_objOptions.PrintWhat)
+        ToolbarItem("Preview").PerformClick()
+        Application.DoEvents()
+        Assert.True(Holds(g_vsPrinter, "StockReport"))
+        Assert.True(Holds(g_vsPrinter, "ItemsToOrder"))
+    End Sub
 End Class
