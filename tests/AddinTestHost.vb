@@ -102,7 +102,7 @@ Friend Module AddinTestHost
         For Each oForm As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
             If oForm.Modal AndAlso oForm.Visible AndAlso Not m_colAnswered.Contains(oForm) Then
                 m_colAnswered.Add(oForm)
-                DialogsSeen.Add(oForm.GetType().Name & ": " & oForm.Text & ": " & AllText(oForm))
+                DialogsSeen.Add(oForm.GetType().Name & ": " & oForm.Text & ": " & AllText(oForm) & MessageText(oForm))
                 If DialogHandler Is Nothing OrElse Not DialogHandler(oForm) Then
                     If oForm.AcceptButton IsNot Nothing Then
                         oForm.AcceptButton.PerformClick()
@@ -141,10 +141,18 @@ Friend Module AddinTestHost
 
     Friend Function AllText(ByVal oControl As Control) As String
         Dim sText As String = ""
+        ' Mono's message box draws its text instead of holding it in a control.
+        Dim oMessage As Reflection.FieldInfo = oControl.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        If oMessage IsNot Nothing Then sText = CStr(oMessage.GetValue(oControl)) & " "
         For Each oChild As Control In oControl.Controls
             sText &= oChild.Text & " " & AllText(oChild)
         Next
         Return sText
+    End Function
+
+    ''' <summary>The message of a message box (Mono draws it, so it is no control's text); "" for other forms.</summary>
+    Private Function MessageText(ByVal oForm As Form) As String
+        Return CStr(oForm.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(oForm))
     End Function
 
     ''' <summary>The dialogs met that contain the text.</summary>

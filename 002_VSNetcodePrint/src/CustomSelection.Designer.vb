@@ -28,6 +28,7 @@ Partial Class CustomSelection
     Friend WithEvents dlgSaveFile As System.Windows.Forms.SaveFileDialog
     Friend WithEvents dlgOpenFile As System.Windows.Forms.OpenFileDialog
     Friend WithEvents btnExport As System.Windows.Forms.ToolBarButton
+    Friend WithEvents btnOptions As System.Windows.Forms.ToolBarButton
     Friend WithEvents imgToolbars As System.Windows.Forms.ImageList
     Friend WithEvents tbrTop As System.Windows.Forms.ToolBar
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
@@ -42,6 +43,7 @@ Partial Class CustomSelection
         Me.btnPreview = New System.Windows.Forms.ToolBarButton
         Me.btnPrint = New System.Windows.Forms.ToolBarButton
         Me.btnExport = New System.Windows.Forms.ToolBarButton
+        Me.btnOptions = New System.Windows.Forms.ToolBarButton
         Me.tbrBottom = New System.Windows.Forms.ToolBar
         Me.btnRefresh = New System.Windows.Forms.ToolBarButton
         Me.btnSave = New System.Windows.Forms.ToolBarButton
@@ -82,7 +84,7 @@ Partial Class CustomSelection
         'tbrTop
         '
         Me.tbrTop.Appearance = System.Windows.Forms.ToolBarAppearance.Flat
-        Me.tbrTop.Buttons.AddRange(New System.Windows.Forms.ToolBarButton() {Me.btnPreview, Me.btnPrint, Me.btnExport})
+        Me.tbrTop.Buttons.AddRange(New System.Windows.Forms.ToolBarButton() {Me.btnPreview, Me.btnPrint, Me.btnExport, Me.btnOptions})
         Me.tbrTop.DropDownArrows = True
         Me.tbrTop.ImageList = Me.imgToolbars
         Me.tbrTop.Name = "tbrTop"
@@ -107,6 +109,11 @@ Partial Class CustomSelection
         Me.btnExport.ImageIndex = 1
         Me.btnExport.Tag = "Export"
         Me.btnExport.ToolTipText = "Export selected nodes"
+        '
+        'btnOptions
+        '
+        Me.btnOptions.Tag = "Options"
+        Me.btnOptions.ToolTipText = "Options"
         '
         'tbrBottom
         '

@@ -2854,6 +2854,8 @@ ExitSub:
                                                     End If
                                             End Select
                                     End Select
+                                    ' A divider may have started a new page: the TOC entry recorded above gets that page.
+                                    If g_objOptions.PrintToc AndAlso m_tocEntries(objTemp.FullName).Equals(tocItem) Then tocItem.PageNumber = g_vsPrinter.CurrentPage : m_tocEntries(objTemp.FullName) = tocItem
                                 End If
                             End If
                             sBuff = objStart.GetLines(CType(lngLine, Integer), CType(lngLine + 1, Integer))
@@ -3341,7 +3343,7 @@ ExitSub:
     ' Output the Procedure Index list
     Private Sub OutputIndex()
         ' Prints the index in two columns on a new page. Each word is searched only from
-        ' m_LastPageIndexed up to the page where this index starts, so the index page itself and
+        ' m_LastPageIndexed up to the page before this index starts, so the index page itself and
         ' the pages of earlier indexes are not searched. Printer settings are saved first and
         ' restored afterwards.
         Dim SEP As Char = "."c
@@ -3392,7 +3394,7 @@ ExitSub:
             .FontName = "Arial"
             .FontSize = 8
 
-            lngCurrentPageID = g_vsPrinter.CurrentPage
+            lngCurrentPageID = g_vsPrinter.CurrentPage - 1
 
             m_fPreview.StartProgress(enProgressMeter.pm_INDEX, m_indexEntries.Count, "")
             n = 0

@@ -264,6 +264,7 @@ Partial Friend Class frmExport
         ' another, and the flag makes that nested call return at once.
         Static m_CheckChanging As Boolean
 
+        If Not CType(sender, RadioButton).Checked Then Exit Sub
         If m_CheckChanging = True Then Exit Sub
         m_CheckChanging = True
 
