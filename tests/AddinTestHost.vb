@@ -102,6 +102,7 @@ Friend Module AddinTestHost
         For Each oForm As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
             If oForm.Modal AndAlso oForm.Visible AndAlso Not m_colAnswered.Contains(oForm) Then
                 m_colAnswered.Add(oForm)
+                AddHandler oForm.VisibleChanged, AddressOf AnsweredForm_VisibleChanged
                 DialogsSeen.Add(oForm.GetType().Name & ": " & oForm.Text & ": " & AllText(oForm) & MessageText(oForm))
                 If DialogHandler Is Nothing OrElse Not DialogHandler(oForm) Then
                     If oForm.AcceptButton IsNot Nothing Then
@@ -112,6 +113,14 @@ Friend Module AddinTestHost
                 End If
             End If
         Next
+    End Sub
+
+    ''' <summary>A form shown again (g_frmOptions is reused) is answered again even when no tick fell between its two showings.</summary>
+    Private Sub AnsweredForm_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Dim oForm As Form = CType(sender, Form)
+        If oForm.Visible Then Exit Sub
+        m_colAnswered.Remove(oForm)
+        RemoveHandler oForm.VisibleChanged, AddressOf AnsweredForm_VisibleChanged
     End Sub
 
     ''' <summary>Clicks an item of the VS.NETcodePrint menu, as a user would, e.g. ClickMenu("Preview", "Current Class/Module").</summary>

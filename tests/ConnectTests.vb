@@ -34,4 +34,50 @@ Public Class ConnectTests
         oConnect.Exec("VSNETcodePrint.Connect.VSNETcodePrint", EnvDTE.vsCommandExecOption.vsCommandExecOptionPromptUser, Nothing, Nothing, bHandled)
         Assert.False(bHandled)
     End Sub
+    Private Function MenuCount() As Integer
+        Return Host().MainMenuStrip.Items.Cast(Of ToolStripItem)().Count(Function(o) o.Text = "VS.NETcodePrint")
+    End Function
+
+    <Fact>
+    Public Sub DisconnectSavesToolbarPlacementAndRemovesMenuThenReconnects()
+        Host()
+        Dim iPosition As MsoBarPosition = g_oToolbar.Position
+        Try
+            g_oToolbar.Position = MsoBarPosition.msoBarBottom
+            Host().Disconnect()
+            Dim xmlSaved As New Xml.XmlDocument
+            xmlSaved.Load(OptionsFile)
+            Dim oToolbar As Xml.XmlElement = CType(xmlSaved.SelectSingleNode("Options/Toolbar"), Xml.XmlElement)
+            Assert.Equal({CInt(MsoBarPosition.msoBarBottom), g_oToolbar.RowIndex, g_oToolbar.Left}, {"Position", "Index", "Left"}.Select(Function(s) CInt(oToolbar.GetAttribute(s))).ToArray())
+            Assert.Equal(0, MenuCount())
+            Host().Connect()
+            Assert.True(g_Initialised)
+            Assert.Equal(1, MenuCount())
+        Finally
+            g_oToolbar.Position = iPosition
+            RestoreOptions()
+            g_objOptions.LoadOptions(OptionsFile, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MissingOptionsFileGivesItsMessageAndLeavesAddinUninitialised()
+        Dim sAway As String = OptionsFile & ".away"
+        Host().Disconnect()
+        File.Move(OptionsFile, sAway)
+        Try
+            DialogsSeen.Clear()
+            Host().Connect()
+            Assert.False(g_Initialised)
+            Assert.True(Seen("options.xml ' does not exist"), String.Join(vbLf, DialogsSeen))
+            Assert.Equal(0, MenuCount())
+        Finally
+            Host().Disconnect()
+            File.Copy(sAway, OptionsFile, True)
+            File.Delete(sAway)
+            Host().Connect()
+        End Try
+        Assert.True(g_Initialised)
+        Assert.Equal(1, MenuCount())
+    End Sub
 End Class

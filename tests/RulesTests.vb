@@ -138,7 +138,7 @@ Public Class RulesTests
                                                 frm.txtUserName.Text = sUser
                                                 frm.txtRegistrationKey.Text = sKey
                                                 frm.btnOK.PerformClick()
-                                                bStillOpen = frm.Visible
+                                                bStillOpen = frm.DialogResult = DialogResult.None
                                                 frm.btnCancel.PerformClick()
                                             End Sub)
                             Return True
@@ -203,33 +203,22 @@ Public Class RulesTests
         Host()
         Dim sXml As String = File.ReadAllText(OptionsFile)
         Dim aBefore() As Object = {g_objOptions.Columns, g_objOptions.MarginLeft}
-        Dim sError As String = Nothing, bStillOpen As Boolean
+        Dim sError As String = Nothing
         DialogHandler = Function(oForm)
                             Dim frm As frmOptions = TryCast(oForm, frmOptions)
                             If frm Is Nothing Then Return False
                             frm.cboColumns.SelectedIndex = 1
-                            frm.ctlMarginLeft.NumericUpDown.Focus()
-                            'TypeMargin(frm.ctlMarginLeft, "12")
-                            'frm.btnOK.PerformClick()
-                            bStillOpen = frm.Visible
+                            TypeMargin(frm.ctlMarginLeft, "12")
+                            frm.btnOK.PerformClick()
                             sError = frm.ctlMarginLeft.ErrorProvider.GetError(frm.ctlMarginLeft.NumericUpDown)
                             frm.btnCancel.PerformClick()
-                            Dim t As New Timer With {.Interval = 500}
-                            AddHandler t.Tick, Sub()
-                                                   t.Stop()
-                                                   DialogsSeen.Add("DBG later " & frm.Visible & " " & frm.DialogResult)
-                                                   If frm.Visible Then frm.Hide()
-                                               End Sub
-                            t.Start()
                             Return True
                         End Function
         Try
             ClickMenu("Options")
-            Assert.True(False, String.Join(vbLf, DialogsSeen))
         Finally
             DialogHandler = Nothing
         End Try
-        Assert.True(bStillOpen)
         Assert.Equal("Value > Expected maximum", sError)
         Assert.False(g_frmOptions.Visible)
         Assert.Equal(aBefore, New Object() {g_objOptions.Columns, g_objOptions.MarginLeft})

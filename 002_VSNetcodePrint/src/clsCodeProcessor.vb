@@ -2855,7 +2855,10 @@ ExitSub:
                                             End Select
                                     End Select
                                     ' A divider may have started a new page: the TOC entry recorded above gets that page.
-                                    If g_objOptions.PrintToc AndAlso m_tocEntries(objTemp.FullName).Equals(tocItem) Then tocItem.PageNumber = g_vsPrinter.CurrentPage : m_tocEntries(objTemp.FullName) = tocItem
+                                    If g_objOptions.PrintToc AndAlso m_tocEntries(objTemp.FullName).Equals(tocItem) Then
+                                        tocItem.PageNumber = g_vsPrinter.CurrentPage
+                                        m_tocEntries(objTemp.FullName) = tocItem
+                                    End If
                                 End If
                             End If
                             sBuff = objStart.GetLines(CType(lngLine, Integer), CType(lngLine + 1, Integer))
