@@ -62,7 +62,9 @@ Namespace AxVSPrinter7Lib
     Friend Module modRender
         Private m_colFonts As New Dictionary(Of String, Font)
         Private m_colInstalled As New HashSet(Of String)(New Drawing.Text.InstalledFontCollection().Families.Select(Function(oFamily) oFamily.Name), StringComparer.OrdinalIgnoreCase)
-        Private m_oMeasure As Graphics = Graphics.FromImage(New Bitmap(1, 1))
+        ' Mono's Graphics holds no reference to its image, so the bitmap is kept here for as long as the Graphics.
+        Private m_oMeasureBitmap As New Bitmap(1, 1)
+        Private m_oMeasure As Graphics = Graphics.FromImage(m_oMeasureBitmap)
         Friend m_oFormat As StringFormat = MakeFormat()
 
         Private Function MakeFormat() As StringFormat
