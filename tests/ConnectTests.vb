@@ -64,6 +64,8 @@ Public Class ConnectTests
     Public Sub MissingOptionsFileGivesItsMessageAndLeavesAddinUninitialised()
         Dim sAway As String = OptionsFile & ".away"
         Host().Disconnect()
+        ' As in a host started afresh, which has no commands object yet.
+        g_objCommands = Nothing
         File.Move(OptionsFile, sAway)
         Try
             DialogsSeen.Clear()
@@ -72,11 +74,13 @@ Public Class ConnectTests
             Assert.True(Seen("options.xml ' does not exist"), String.Join(vbLf, DialogsSeen))
             Assert.Equal(0, MenuCount())
         Finally
+            DialogsSeen.Clear()
             Host().Disconnect()
             File.Copy(sAway, OptionsFile, True)
             File.Delete(sAway)
             Host().Connect()
         End Try
+        Assert.Empty(DialogsSeen)
         Assert.True(g_Initialised)
         Assert.Equal(1, MenuCount())
     End Sub

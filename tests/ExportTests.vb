@@ -8,7 +8,7 @@ Public Class ExportTests
         OpenAt("Inventory.vb", "Return m_colItems.Count")
         ClosePreviews()
         m_colMessages.Clear()
-        g_objOptions.PrintWhat = enPrintWhat.pwCurrentClass
+        CType(ToolbarItem("Print What?"), ToolStripComboBox).SelectedItem = "Current Class/Module"
         g_objOptions.ExportFormat = efFormat
         g_objOptions.ExportPath = sFolder
         DialogHandler = Function(oForm)

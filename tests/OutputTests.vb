@@ -43,7 +43,7 @@ Public Class OutputTests
     <InlineData(enPrintWhat.pwCurrentProjectItem, "Program.vb", "", "aArgs", "ItemsToOrder")>
     <InlineData(enPrintWhat.pwCurrentNamespace, "Inventory.vb", "Return m_colItems.Count", "StockStatus", "Generic")>
     <InlineData(enPrintWhat.pwSelectedProjects, "", "Sample", "WriteReport", "")>
-    <InlineData(enPrintWhat.pwSelectedProjectItems, "Inventory.vb", "Reports.vb", "REPORT_WIDTH", "ItemsToOrder")>
+    <InlineData(enPrintWhat.pwSelectedProjectItems, "", "Reports.vb", "REPORT_WIDTH", "ItemsToOrder")>
     <InlineData(enPrintWhat.pwSolutionDetails, "", "", "Project Details for 'Sample'", "ItemsToOrder")>
     Public Sub EachScopePreviewsItsOwnCode(ByVal intWhat As Integer, ByVal sFile As String, ByVal sSelect As String, ByVal sHeld As String, ByVal sNotHeld As String)
         Dim pwWhat As enPrintWhat = CType(intWhat, enPrintWhat)
@@ -57,6 +57,22 @@ Public Class OutputTests
             Host().SelectItems()
             ClosePreviews()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub OnlyTheDeclarationLineOfAnElementTakesTheHeaderFont()
+        OpenAt("Inventory.vb", "Return m_colItems.Count")
+        Dim oPrinter = Output(enOutputType.otPreview, enPrintWhat.pwCurrentClass)
+        Dim colFonts As New List(Of String)
+        For intPage As Integer = 1 To oPrinter.PageCount
+            For Each oItem As Object In CType(Field(CType(Field(Field(g_vsPrinter, "m_oDoc"), "Pages"), IList)(intPage - 1), "Items"), IList)
+                If CInt(Field(oItem, "Kind")) = 0 AndAlso {"Class", "Return"}.Contains(CStr(Field(oItem, "Text"))) Then colFonts.Add(CStr(Field(oItem, "Text")) & "|" & CStr(Field(oItem, "FontName")))
+            Next
+        Next
+        Dim sHeader As String = CType(g_objOptions.Fonts("ClassModuleHeader"), clsFont).Name, sKeyword As String = CType(g_objOptions.Fonts("Keyword"), clsFont).Name
+        Assert.Equal("Class|" & sHeader, colFonts.First())
+        Assert.Equal(New String() {"Return|" & sKeyword}, colFonts.Skip(1).Distinct().ToArray())
+        ClosePreviews()
     End Sub
 
     <Fact>

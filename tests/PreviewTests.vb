@@ -27,6 +27,8 @@ Public Class PreviewTests
         ClosePreviews()
         CType(ToolbarItem("Print What?"), ToolStripComboBox).SelectedItem = "Current Project"
         Assert.Equal(enPrintWhat.pwCurrentProject, g_objOptions.PrintWhat)
+        ' As a Custom Selection preview leaves it: the toolbar still outputs what its combo shows.
+        g_objOptions.PrintWhat = enPrintWhat.pwCustomSelection
         ToolbarItem("Preview").PerformClick()
         Application.DoEvents()
         Assert.True(Holds(g_vsPrinter, "StockReport"))

@@ -55,6 +55,26 @@ Public Class ctrlDecimalTests
         Assert.Contains(7.25D, m_Changed)
     End Sub
 
+    <Fact>
+    Public Sub OneKeyEntryAfterAnAcceptedEntryIsTheNewValue()
+        ShowForm()
+        Assert.True(TypeAndLeave("7.25"))
+        m_Ctrl.NumericUpDown.Focus()
+        Application.DoEvents()
+        Assert.True(TypeAndLeave("9"))
+        Assert.Equal(9D, m_Ctrl.Value)
+        Assert.Equal(9D, m_Changed.Last())
+    End Sub
+
+    <Fact>
+    Public Sub AcceptedEntryWithWholeMaximumAndFourDecimalPlacesDoesNotThrow()
+        ShowForm()
+        m_Ctrl.Maximum = 20D
+        m_Ctrl.DecimalPlaces = 4
+        Assert.True(TypeAndLeave("7.25"))
+        Assert.Equal(7.25D, m_Ctrl.Value)
+    End Sub
+
     <Theory>
     <InlineData("", "Field cannot be empty")>
     <InlineData("abc", "Non numeric value")>

@@ -35,7 +35,7 @@ Partial Class ctrlDecimal
         Me.NumericUpDown.Name = "NumericUpDown"
         Me.NumericUpDown.Size = New System.Drawing.Size(56, 20)
         Me.NumericUpDown.TabIndex = 0
-        Me.NumericUpDown.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
+        Me.NumericUpDown.TextAlign = System.Windows.Forms.HorizontalAlignment.Left
         Me.NumericUpDown.Value = New Decimal(New Integer() {5, 0, 0, 65536})
         '
         'ErrorProvider

@@ -85,10 +85,9 @@ Public Class ctrlDecimal
 
             Dim FormattedText As String
 
-            ' Example: Maximum 10.5 gives "10.5", length 4; with DecimalPlaces 2 that is 4 - 2 - 1
-            ' = 1, so the pattern is "#0.00". DecimalPlaces above 3, or a Maximum string too short
-            ' for its decimals, makes Substring throw.
-            FormattedText = "#########".Substring(1, (Me.NumericUpDown.Maximum.ToString().Length - Me.NumericUpDown.DecimalPlaces) - 1) & "0." & "0000".Substring(1, Me.NumericUpDown.DecimalPlaces)
+            ' Example: Maximum 10.5 has two whole digits, so with DecimalPlaces 2 the pattern is
+            ' "#0.00".
+            FormattedText = New String("#"c, Decimal.Truncate(Me.NumericUpDown.Maximum).ToString().Length - 1) & "0." & New String("0"c, Me.NumericUpDown.DecimalPlaces)
 
             Me.NumericUpDown.Text = String.Format(Me.NumericUpDown.Text, FormattedText)
 
@@ -191,6 +190,8 @@ Public Class ctrlDecimal
     Private Sub NumericUpDown_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles NumericUpDown.Validated
 
         ' Raised on every leave that passed validation (reading Value before it would reset the text) or click, even when the value has not changed.
+        ' The checked text is the value: Mono may not parse a one-key entry back into Value.
+        NumericUpDown.Value = Decimal.Parse(NumericUpDown.Text)
         RaiseEvent ValueChanged(NumericUpDown.Value)
 
     End Sub

@@ -71,7 +71,7 @@ Public Class Connect
                 g_objCommands.DeleteMenu()
             End If
             g_wndCustomSelection = Nothing
-            g_frmOptions.Dispose()
+            If Not (g_frmOptions Is Nothing) Then g_frmOptions.Dispose()
             g_frmOptions = Nothing
         Catch ex As NullReferenceException
             ShowError(ex, sSection)
@@ -545,16 +545,19 @@ Friend Class clsCommands
 
 #Region "Handle print button"
     Private Sub oPrint_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles oPrint.Click
+        oPrintWhat_Change(oPrintWhat)
         g_objCodeProcessor.OutputSourceCode(enOutputType.otPrint, Nothing)
     End Sub
 #End Region
 #Region "Handle preview button"
     Private Sub oPreview_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles oPreview.Click
+        oPrintWhat_Change(oPrintWhat)
         g_objCodeProcessor.OutputSourceCode(enOutputType.otPreview, Nothing)
     End Sub
 #End Region
 #Region "Handle export button"
     Private Sub oExport_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles oExport.Click
+        oPrintWhat_Change(oPrintWhat)
         g_objCodeProcessor.OutputSourceCode(enOutputType.otExport, Nothing)
     End Sub
 #End Region

@@ -89,6 +89,7 @@ Partial Class CustomSelection
         Me.tbrTop.ImageList = Me.imgToolbars
         Me.tbrTop.Name = "tbrTop"
         Me.tbrTop.ShowToolTips = True
+        Me.tbrTop.TextAlign = System.Windows.Forms.ToolBarTextAlign.Right
         Me.tbrTop.Size = New System.Drawing.Size(240, 25)
         Me.tbrTop.TabIndex = 1
         '
@@ -96,23 +97,27 @@ Partial Class CustomSelection
         '
         Me.btnPreview.ImageIndex = 5
         Me.btnPreview.Tag = "Preview"
+        Me.btnPreview.Text = "Preview"
         Me.btnPreview.ToolTipText = "Preview selected nodes"
         '
         'btnPrint
         '
         Me.btnPrint.ImageIndex = 0
         Me.btnPrint.Tag = "Print"
+        Me.btnPrint.Text = "Print"
         Me.btnPrint.ToolTipText = "Print selected nodes"
         '
         'btnExport
         '
         Me.btnExport.ImageIndex = 1
         Me.btnExport.Tag = "Export"
+        Me.btnExport.Text = "Export"
         Me.btnExport.ToolTipText = "Export selected nodes"
         '
         'btnOptions
         '
         Me.btnOptions.Tag = "Options"
+        Me.btnOptions.Text = "Options"
         Me.btnOptions.ToolTipText = "Options"
         '
         'tbrBottom
@@ -132,18 +137,21 @@ Partial Class CustomSelection
         '
         Me.btnRefresh.ImageIndex = 4
         Me.btnRefresh.Tag = "Refresh"
+        Me.btnRefresh.Text = "Refresh"
         Me.btnRefresh.ToolTipText = "Refresh the Solution explorer above"
         '
         'btnSave
         '
         Me.btnSave.ImageIndex = 3
         Me.btnSave.Tag = "Save"
+        Me.btnSave.Text = "Save"
         Me.btnSave.ToolTipText = "Save the nodes selection above to a file"
         '
         'btnRestore
         '
         Me.btnRestore.ImageIndex = 2
         Me.btnRestore.Tag = "Restore"
+        Me.btnRestore.Text = "Restore"
         Me.btnRestore.ToolTipText = "Restore the nodes selection above from a file"
         '
         'CustomSelection

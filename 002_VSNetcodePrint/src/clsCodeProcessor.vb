@@ -1928,7 +1928,7 @@ Friend Class clsCodeProcessor
                     For Each SelItm In SelItm.Collection
                         If TypeOf SelItm.ProjectItem Is EnvDTE.ProjectItem Then
                             ' Check that the language is not C#
-                            If CheckLanguage(g_objDTE.ActiveDocument.ProjectItem.ContainingProject) = "" Then
+                            If CheckLanguage(SelItm.ProjectItem.ContainingProject) = "" Then
                                 OutputProjectItem(SelItm.ProjectItem)
                             End If
                             If g_fCancelPrinting Then
@@ -2864,7 +2864,7 @@ ExitSub:
                             sBuff = objStart.GetLines(CType(lngLine, Integer), CType(lngLine + 1, Integer))
                             sBuff = NormaliseSourceCode(sBuff)
 
-                            OutputVBStatement(sBuff, iElementKind, sBuff, iElementKind)
+                            OutputVBStatement(sBuff, iElementKind, sBuff, Main.isMemberDeclaration(sBuff, iElementKind))
                             m_fPreview.ShowProgress(Main.enProgressMeter.pm_MEMBER, MemberProgressCounter, "")
                             MemberProgressCounter = MemberProgressCounter + 1
 

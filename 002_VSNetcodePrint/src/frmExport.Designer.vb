@@ -73,7 +73,7 @@ Partial Class frmExport
         Me.btnSelectExportFile.BackColor = System.Drawing.SystemColors.Control
         Me.btnSelectExportFile.Location = New System.Drawing.Point(264, 28)
         Me.btnSelectExportFile.Name = "btnSelectExportFile"
-        Me.btnSelectExportFile.Size = New System.Drawing.Size(20, 20)
+        Me.btnSelectExportFile.Size = New System.Drawing.Size(20, 24)
         Me.btnSelectExportFile.TabIndex = 2
         Me.btnSelectExportFile.Text = "..."
         '
@@ -134,7 +134,7 @@ Partial Class frmExport
         Me.btnExport.FlatStyle = System.Windows.Forms.FlatStyle.Popup
         Me.btnExport.Location = New System.Drawing.Point(128, 244)
         Me.btnExport.Name = "btnExport"
-        Me.btnExport.Size = New System.Drawing.Size(76, 20)
+        Me.btnExport.Size = New System.Drawing.Size(76, 24)
         Me.btnExport.TabIndex = 5
         Me.btnExport.Text = "&Export"
         '
@@ -143,7 +143,7 @@ Partial Class frmExport
         Me.btnCancel.FlatStyle = System.Windows.Forms.FlatStyle.Popup
         Me.btnCancel.Location = New System.Drawing.Point(212, 244)
         Me.btnCancel.Name = "btnCancel"
-        Me.btnCancel.Size = New System.Drawing.Size(72, 20)
+        Me.btnCancel.Size = New System.Drawing.Size(72, 24)
         Me.btnCancel.TabIndex = 6
         Me.btnCancel.Text = "&Cancel"
         '
