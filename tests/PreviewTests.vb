@@ -8,7 +8,10 @@ Public Class PreviewTests
         Assert.True(Seen("evaluation copy"), String.Join(vbLf, DialogsSeen))
         Assert.True(Holds(oPrinter, "decPrice"))
         Assert.False(Holds(oPrinter, "m_lngQuantity"))
-        Assert.True(Application.OpenForms.OfType(Of frmPreview)().Single().Visible)
+        With Application.OpenForms.OfType(Of frmPreview)().Single()
+            Assert.True(.Visible)
+            Assert.StartsWith(.Left & "," & .Top & ",", g_objOptions.PreviewWindowCoordinates)
+        End With
     End Sub
 
     <Fact>

@@ -100,6 +100,7 @@ Public Class frmPreview
                     ' The order Left, Top, Height, Width must match the string written in
                     ' frmPreview_Closing. A value that is not numeric throws here, and the rest of
                     ' the load, including filling both combos, is skipped.
+                    .StartPosition = FormStartPosition.Manual
                     .Left = CInt(x(0))
                     .Top = CInt(x(1))
                     .Height = CInt(x(2))
