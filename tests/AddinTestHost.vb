@@ -41,6 +41,9 @@ Friend Module AddinTestHost
             m_frmHost = StartHost(CopySample())
             m_frmHost.Connect()
             Application.DoEvents()
+            ' Closed on this thread at the run's end: else the finalizer thread disposes the toolbar's combo box, which
+            ' waits for this thread's message loop and can crash the runtime's exit.
+            AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() m_frmHost.Dispose()
         End If
         Return m_frmHost
     End Function
