@@ -107,15 +107,22 @@ Friend Module AddinTestHost
                 m_colAnswered.Add(oForm)
                 AddHandler oForm.VisibleChanged, AddressOf AnsweredForm_VisibleChanged
                 DialogsSeen.Add(oForm.GetType().Name & ": " & oForm.Text & ": " & AllText(oForm) & MessageText(oForm))
-                If DialogHandler Is Nothing OrElse Not DialogHandler(oForm) Then
-                    If oForm.AcceptButton IsNot Nothing Then
-                        oForm.AcceptButton.PerformClick()
-                    Else
-                        oForm.DialogResult = DialogResult.OK
-                    End If
-                End If
+                ' Answered after this tick: Mono fires no tick while one runs, so a dialog that the answer opens
+                ' (a message box) would never be answered.
+                Dim frmDialog As Form = oForm
+                oForm.BeginInvoke(New MethodInvoker(Sub() Answer(frmDialog)))
             End If
         Next
+    End Sub
+
+    Private Sub Answer(ByVal oForm As Form)
+        If DialogHandler Is Nothing OrElse Not DialogHandler(oForm) Then
+            If oForm.AcceptButton IsNot Nothing Then
+                oForm.AcceptButton.PerformClick()
+            Else
+                oForm.DialogResult = DialogResult.OK
+            End If
+        End If
     End Sub
 
     ''' <summary>A form shown again (g_frmOptions is reused) is answered again even when no tick fell between its two showings.</summary>
