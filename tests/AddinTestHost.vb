@@ -19,12 +19,13 @@ Friend Module AddinTestHost
     Private WithEvents m_tmrDialogs As Timer
     Private m_colAnswered As New List(Of Form)
 
-    ''' <summary>A fresh copy of the sample solution (Sample.vbproj, Inventory.vb, Program.vb, Reports.vb).</summary>
+    ''' <summary>A fresh copy of the sample solution (Sample.vbproj, Inventory.vb, Program.vb, Reports.vb, Suppliers\Supplier.vb).</summary>
     Friend Function CopySample() As String
+        Dim sSample As String = Path.Combine(RepoFolder, "stubs/VSHost/Sample")
         Dim sFolder As String = Path.Combine(Path.GetTempPath(), "VSNETcodePrintTests", Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(sFolder)
-        For Each sFile As String In Directory.GetFiles(Path.Combine(RepoFolder, "stubs/VSHost/Sample"))
-            File.Copy(sFile, Path.Combine(sFolder, Path.GetFileName(sFile)))
+        For Each sFile As String In Directory.GetFiles(sSample, "*.*", SearchOption.AllDirectories)
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(sFolder, sFile.Substring(sSample.Length + 1))))
+            File.Copy(sFile, Path.Combine(sFolder, sFile.Substring(sSample.Length + 1)))
         Next
         Return sFolder
     End Function

@@ -57,8 +57,10 @@ Public Class CustomSelectionTests
             Node("Sample", "Inventory.vb", "StockItem (Class)", "Status (Function)").Checked = False
             Assert.False(nClass.Checked)
             Node("Sample", "Reports.vb", "WriteReport (Function)").Checked = True
+            ' A file in a folder, and the second class of its file.
+            Node("Sample", "Supplier.vb", "DeliveryDays (Function)").Checked = True
             Click(g_objCustomSelection.tbrTop, g_objCustomSelection.btnPreview)
-            Assert.True(Holds(g_vsPrinter, "PriceWithTax") And Holds(g_vsPrinter, "m_decPrice") And Holds(g_vsPrinter, "WriteReport"))
+            Assert.True(Holds(g_vsPrinter, "PriceWithTax") And Holds(g_vsPrinter, "m_decPrice") And Holds(g_vsPrinter, "WriteReport") And Holds(g_vsPrinter, "DeliveryDays"))
             Assert.False(Holds(g_vsPrinter, "m_lngQuantity") Or Holds(g_vsPrinter, "TotalValue") Or Holds(g_vsPrinter, "REPORT_WIDTH"))
         Finally
             ClosePreviews()
@@ -78,9 +80,11 @@ Public Class CustomSelectionTests
             DialogHandler = TypeFileName(sFile)
             Click(g_objCustomSelection.tbrBottom, g_objCustomSelection.btnSave)
             Assert.Equal(colChecked, File.ReadAllLines(sFile).ToList())
+            ' Two overloads of a method share their node path, so a saved line may come twice.
+            File.AppendAllText(sFile, colChecked.Last() & vbCrLf)
             Click(g_objCustomSelection.tbrBottom, g_objCustomSelection.btnRefresh)
             Assert.Empty(CheckedPaths())
-            Assert.Equal(3, Node("Sample").Nodes.Count)
+            Assert.Equal(4, Node("Sample").Nodes.Count)
             DialogHandler = TypeFileName(sFile)
             Click(g_objCustomSelection.tbrBottom, g_objCustomSelection.btnRestore)
             Assert.Equal(colChecked, CheckedPaths())

@@ -42,7 +42,7 @@ Public Class OutputTests
     <InlineData(enPrintWhat.pwCurrentSolution, "Program.vb", "", "ItemsToOrder", "")>
     <InlineData(enPrintWhat.pwCurrentProjectItem, "Program.vb", "", "aArgs", "ItemsToOrder")>
     <InlineData(enPrintWhat.pwCurrentNamespace, "Inventory.vb", "Return m_colItems.Count", "StockStatus", "Generic")>
-    <InlineData(enPrintWhat.pwSelectedProjects, "", "Sample", "WriteReport", "")>
+    <InlineData(enPrintWhat.pwSelectedProjects, "", "Sample", "DeliveryDays", "")>
     <InlineData(enPrintWhat.pwSelectedProjectItems, "", "Reports.vb", "REPORT_WIDTH", "ItemsToOrder")>
     <InlineData(enPrintWhat.pwSolutionDetails, "", "", "Project Details for 'Sample'", "ItemsToOrder")>
     Public Sub EachScopePreviewsItsOwnCode(ByVal intWhat As Integer, ByVal sFile As String, ByVal sSelect As String, ByVal sHeld As String, ByVal sNotHeld As String)
@@ -88,13 +88,21 @@ Public Class OutputTests
     <Fact>
     Public Sub ProjectDetailsListPropertiesReferencesAndItemLineCounts()
         OpenAt("Program.vb")
-        Dim oPrinter = Output(enOutputType.otPreview, enPrintWhat.pwProjectDetails)
-        Assert.Equal(VSPrinter7Lib.OrientationSettings.orLandscape, oPrinter.Orientation)
-        Assert.Equal("Sample", After(1, "RootNamespace"))
-        Assert.True(Holds(oPrinter, "Microsoft.VisualBasic"))
-        Assert.Equal(CStr(LineOf("Program.vb", "End Module") - LineOf("Program.vb", "Module Program") + 1), After(oPrinter.FindText("Project Items", True, 1, 0, 0), "Program.vb", 2))
-        Assert.True(Holds(oPrinter, "Total Number of source code lines"))
-        ClosePreviews()
+        ' A property without a value, as Visual Studio has some.
+        Dim oVersion As EnvDTE.Property = Host().DTE.Solution.Projects.Item(1).Properties.Item("Version")
+        oVersion.Value = Nothing
+        Try
+            Dim oPrinter = Output(enOutputType.otPreview, enPrintWhat.pwProjectDetails)
+            Assert.Equal(VSPrinter7Lib.OrientationSettings.orLandscape, oPrinter.Orientation)
+            Assert.Equal("Sample", After(1, "RootNamespace"))
+            Assert.True(Holds(oPrinter, "Microsoft.VisualBasic"))
+            Assert.Equal(CStr(LineOf("Program.vb", "End Module") - LineOf("Program.vb", "Module Program") + 1), After(oPrinter.FindText("Project Items", True, 1, 0, 0), "Program.vb", 2))
+            Assert.True(Holds(oPrinter, "Supplier.vb"))
+            Assert.True(Holds(oPrinter, "Total Number of source code lines"))
+        Finally
+            oVersion.Value = "1.2.0"
+            ClosePreviews()
+        End Try
     End Sub
 
     <Fact>
@@ -217,6 +225,12 @@ Public Class OutputTests
                 .cmdActualPage.PerformClick()
                 Assert.Equal(4, CInt(oPrinter.ZoomMode))
                 Assert.Equal(4, CInt(g_objOptions.ZoomMode))
+                ' A click on the page zooms in by a quarter and switches to percentage.
+                Dim dblShown As Double = oPrinter.Zoom
+                GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oPrinter, {New MouseEventArgs(MouseButtons.Left, 1, 50, 50, 0)})
+                Assert.Equal(0, .cmbZoomMode.SelectedIndex)
+                Assert.Equal(dblShown * 1.25, oPrinter.Zoom)
+                Assert.Equal(CStr(oPrinter.Zoom) & "%", .cmbZoom.Text)
             End With
         Finally
             g_objOptions.Zoom = dblZoom
@@ -291,6 +305,8 @@ Public Class OutputTests
             Assert.True(Seen("evaluation copy"))
             Assert.Equal({"Page001_Copy1", "Page002_Copy1", "Page003_Copy1"}, Printed(sFolder))
             Assert.Empty(Application.OpenForms.OfType(Of frmPreview)())
+            ' Printing leaves no preview form to dispose.
+            g_objCodeProcessor.Dispose()
         Finally
             g_objOptions.Device = ""
             ClosePreviews()

@@ -14,6 +14,31 @@ Public Class PreviewTests
         End With
     End Sub
 
+    ''' <summary>A second output asked for while the nag of the first is up is refused, and the first goes on.</summary>
+    <Fact>
+    Public Sub OutputAskedDuringARunIsRefusedAndTheRunGoesOn()
+        OpenAt("Program.vb")
+        ClosePreviews()
+        CType(ToolbarItem("Print What?"), ToolStripComboBox).SelectedItem = "Current ProjectItem"
+        DialogsSeen.Clear()
+        DialogHandler = Function(oForm)
+                            If TypeOf oForm Is frmRegisterNag Then g_objCodeProcessor.OutputSourceCode(enOutputType.otPreview, Nothing)
+                            Return False
+                        End Function
+        Try
+            ToolbarItem("Preview").PerformClick()
+            Application.DoEvents()
+        Finally
+            DialogHandler = Nothing
+        End Try
+        Assert.True(Seen("is in progress"), String.Join(vbLf, DialogsSeen))
+        Assert.False(Seen("Component:"), String.Join(vbLf, DialogsSeen))
+        Assert.True(Application.OpenForms.OfType(Of frmPreview)().Single().Visible)
+        Assert.True(Holds(g_vsPrinter, "aArgs"))
+        Assert.Equal(enOperations.NO_OPERATION, g_CurrentOperation)
+        ClosePreviews()
+    End Sub
+
     <Fact>
     Public Sub MenuItemPreviewsTheClassAtTheCaret()
         OpenAt("Inventory.vb", "Return m_colItems.Count")

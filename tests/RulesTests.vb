@@ -100,6 +100,23 @@ Public Class RulesTests
     End Sub
 
     <Fact>
+    Public Sub SettingsAreWrittenToTheirFile()
+        Dim sFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "settings.xml")
+        Dim bExisted As Boolean = File.Exists(sFile)
+        Dim sBefore As String = If(bExisted, File.ReadAllText(sFile), "")
+        Directory.CreateDirectory(Path.GetDirectoryName(sFile))
+        Try
+            Dim oSettings As New Settings
+            Settings.SaveSetting("VSNETcodePrintTest", "42")
+            Dim dsRead As New DataSet
+            dsRead.ReadXml(sFile)
+            Assert.Equal("42", CStr(dsRead.Tables(0).Rows(0)("VSNETcodePrintTest")))
+        Finally
+            If bExisted Then File.WriteAllText(sFile, sBefore) Else File.Delete(sFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub KeywordsLoadWithTheirIndentAndConnection()
         Dim oKeywords As New clsKeywords
         Assert.True(oKeywords.LoadLanguageKeywords(enSupportedLanguages.SUPPORTED_LANGUAGE_VB))
@@ -120,6 +137,40 @@ Public Class RulesTests
         Dim oIndent As New clsIndent With {.ResetIndentation = 0}
         Dim aLevels = aLines.Select(Function(s) oIndent.getIndentation(s, g_objCodeProcessor.ParseVBStatement(s))).ToArray()
         Assert.Equal(New Double() {0, 1, 2, 3, 4, 5, 3, 2, 1, 2, 1, 1, 0}, aLevels)
+    End Sub
+
+    ''' <summary>Interface members, MustOverride members and auto-implemented properties have no End: they open no level
+    ''' and no connection.</summary>
+    <Fact>
+    Public Sub DeclarationsWithoutEndOpenNoBlock()
+        Host()
+        Dim aLines() As String = {"Public Interface IShape", "Function Area() As Double", "ReadOnly Property Name As String", "End Interface",
+            "Public MustInherit Class Shape", "Public Property Id As Integer", "Public MustOverride Function Area() As Double",
+            "Public Property Size As Integer", "Get", "Return 1", "End Get", "End Property", "End Class"}
+        Dim oIndent As New clsIndent With {.ResetIndentation = 0}
+        Dim aLevels = aLines.Select(Function(s) oIndent.getIndentation(s, g_objCodeProcessor.ParseVBStatement(s))).ToArray()
+        Assert.Equal(New Double() {0, 0, 0, 0, 0, 1, 1, 1, 2, 3, 2, 1, 0}, aLevels)
+        Assert.Equal(-1, OpenConnections(aLines))
+    End Sub
+
+    ''' <summary>Analyses and draws each line as a preview does; returns the index of the top open connection (-1: none).</summary>
+    Private Function OpenConnections(ByVal aLines() As String) As Integer
+        If g_vsPrinter Is Nothing Then Output(enOutputType.otPreview, enPrintWhat.pwCurrentSolution)
+        ClosePreviews()
+        DialogsSeen.Clear()
+        Dim oConnections As New clsDrawConnections
+        For Each sLine As String In aLines
+            oConnections.AnalyseVBStatementForConnections(sLine, g_objCodeProcessor.ParseVBStatement(sLine))
+            oConnections.DrawConnections()
+        Next
+        Assert.Empty(DialogsSeen)
+        Return CInt(GetType(clsDrawConnections).GetField("m_TOS", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oConnections))
+    End Function
+
+    <Fact>
+    Public Sub CaseWithABlockAfterItsColonDrawsWithoutError()
+        Host()
+        OpenConnections({"Public Sub Run()", "Select Case i", "Case 1 : For j = 1 To 2", "Total += j", "Next", "End Select", "End Sub"})
     End Sub
 
     <Theory>

@@ -89,7 +89,7 @@ Public Class ctrlDecimal
             ' "#0.00".
             FormattedText = New String("#"c, Decimal.Truncate(Me.NumericUpDown.Maximum).ToString().Length - 1) & "0." & New String("0"c, Me.NumericUpDown.DecimalPlaces)
 
-            Me.NumericUpDown.Text = String.Format(Me.NumericUpDown.Text, FormattedText)
+            Me.NumericUpDown.Text = Format(CDec(Me.NumericUpDown.Text), FormattedText)
 
             m_ControlEntered = False
 
@@ -124,12 +124,13 @@ Public Class ctrlDecimal
                 If NumericUpDown.DecimalPlaces > 0 Then
 
                     ' Discard multiple occurrences of the decimal separator
-                    m_ControlEntered = False
                     Index = Me.NumericUpDown.Text.IndexOf(m_DecimalSeparator)
-                    ' A second decimal separator is rejected.
-                    If Index >= 0 Then
+                    ' A second decimal separator is rejected, but not the first key after entering
+                    ' the box, which replaces the selected text.
+                    If Index >= 0 And Not m_ControlEntered Then
                         e.Handled = True
                     End If
+                    m_ControlEntered = False
 
                 End If
 

@@ -267,7 +267,7 @@ Friend Class clsCommands
         ' Option Compare Text makes this match case-insensitive; only this one command name
         ' returns True.
         Select Case cmdName
-            Case "VS.NetcodePrint.Connect.VS.NetcodePrint"
+            Case "VSNETcodePrint.Connect.VSNETcodePrint"
                 Return True
             Case Else
                 Return False
@@ -637,7 +637,7 @@ Friend Class Settings
 
     End Function
 
-    'Saves the specified setting and its value
+    'Saves the specified setting and its value, and writes them all to the settings file
     Public Shared Sub SaveSetting(ByVal SettingName As String, ByVal Value As String)
 
         'Reference the table
@@ -652,6 +652,7 @@ Friend Class Settings
 
         'Set the value
         oDT.Rows(0)(SettingName) = Value
+        dsSettings.WriteXml(FileName)
 
     End Sub
 End Class

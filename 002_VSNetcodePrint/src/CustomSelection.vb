@@ -119,15 +119,14 @@ Public Class CustomSelection
 
                 While Not EOF(nFile)
                     sLine = LineInput(nFile)
-                    ' Hashtable.Add throws on a duplicate line. The error is then shown and
-                    ' CheckNodes is skipped, so nothing is restored.
-                    sltCheckedNodes.Add(sLine, sLine)
+                    ' Overloads share one node path, so a line may come twice; it is kept once.
+                    sltCheckedNodes(sLine) = sLine
                 End While
-
-                CheckNodes(trwSolution.Nodes(0), sltCheckedNodes)
 
                 aFileNumbers(0) = nFile
                 FileClose(aFileNumbers)
+
+                CheckNodes(trwSolution.Nodes(0), sltCheckedNodes)
             End If
 
 
@@ -294,6 +293,10 @@ Public Class CustomSelection
             End If
 
             If ProjectItem.FileCodeModel Is Nothing Then
+                ' A folder has no code model: its own items are loaded in its place.
+                For Each oItem As ProjectItem In ProjectItem.ProjectItems
+                    LoadProjectItem(ParentNode, oItem)
+                Next
                 Exit Sub
             End If
 
@@ -305,15 +308,17 @@ Public Class CustomSelection
             ' next item.
             Try
                 If els.Count > 0 Then
-                    ' EnvDTE collections are 1-based. Only the first top-level code element of a
-                    ' file is loaded. Files without a code model or with no elements get no node.
-                    el = els.Item(1)
+                    ' Every top-level namespace and type of the file is loaded; its option and
+                    ' imports statements are not. Files without a code model or with no elements
+                    ' get no node.
                     n = ParentNode.Nodes.Add(ProjectItem.Name)
                     n.ForeColor = Color.Blue
                     n.Tag = ProjectItem
                     n.ImageIndex = 1
                     n.SelectedImageIndex = 1
-                    LoadCodeElement(n, el)
+                    For Each el In els
+                        If TypeOf el Is CodeNamespace Or el.IsCodeType Then LoadCodeElement(n, el)
+                    Next
                     n.Expand()
                 End If
             Catch ex As Exception

@@ -925,8 +925,8 @@ Friend Class clsCodeProcessor
                             If Main.Includes(strCurrentToken, "<Img") Then
                                 ' The image path is the text after "SRC=" up to ">", with
                                 ' surrounding double quotes removed. A path that does not exist as
-                                ' given is tried relative to the folder of the active project's
-                                ' build file.
+                                ' given is tried relative to the folder of the printed project's
+                                ' file.
                                 strBuffer = Main.After(strCurrentToken, "<Img ")
                                 strPath = Main.After(strBuffer, "SRC=")
                                 Buffer = Main.Before(strPath, ">")
@@ -940,7 +940,7 @@ Friend Class clsCodeProcessor
                                 End If
 
                                 If Not (System.IO.File.Exists(Buffer)) Then
-                                    Buffer = Main.ParsePath(CType(CType(g_objDTE, Object).ActiveVBProject.BuildFileName, String), Main.ParseParts.DrvDir) & "\" & Buffer
+                                    Buffer = Main.ParsePath(g_CurrentProject.FullName, Main.ParseParts.DrvDir) & "\" & Buffer
                                 End If
                                 If System.IO.File.Exists(Buffer) Then
                                     ' The picture gets paragraphs of its own and is shifted right
@@ -1472,8 +1472,9 @@ Friend Class clsCodeProcessor
         ' running, sets up the printer, prints what PrintWhat selects, adds the TOC and cover
         ' sheet, then prints, converts or leaves the preview open. Every exit inside the Try,
         ' including the cancelled dialogs, runs the Finally block, which resets the operation, the
-        ' cancel flag and the export file.
+        ' cancel flag and the export file, unless the call was refused for a run in progress.
         Dim COMPONENT As String
+        Dim fOtherRunInProgress As Boolean
 
         ' Also set by DrawPara and OutputProjectDetails. If it is still False at the end, the
         ' document is discarded and the preview form is disposed.
@@ -1567,6 +1568,7 @@ Friend Class clsCodeProcessor
                 s = s & " is in progress progress"
 
                 MsgBox(s, MsgBoxStyle.Exclamation)
+                fOtherRunInProgress = True
                 Exit Sub
             End If
 
@@ -2144,37 +2146,40 @@ Friend Class clsCodeProcessor
             ShowError(ex, COMPONENT)
 
         Finally
-            ' When nothing was output, the preview form is closed and disposed and m_fPreview is
-            ' set to Nothing. Printing also disposes it below. After such a run m_fPreview stays
-            ' Nothing until the next OutputSourceCode call.
-            If g_SomeOutputGenerated = False Then
-                If Not m_fPreview Is Nothing Then
-                    m_fPreview.cmdClose.Text = "&Close"
-                    m_fPreview.Close()
-                    m_fPreview.Dispose()
-                    m_fPreview = Nothing
+            ' A call refused because another run is in progress leaves that run's form and state alone.
+            If Not fOtherRunInProgress Then
+                ' When nothing was output, the preview form is closed and disposed and m_fPreview is
+                ' set to Nothing. Printing also disposes it below. After such a run m_fPreview stays
+                ' Nothing until the next OutputSourceCode call.
+                If g_SomeOutputGenerated = False Then
+                    If Not m_fPreview Is Nothing Then
+                        m_fPreview.cmdClose.Text = "&Close"
+                        m_fPreview.Close()
+                        m_fPreview.Dispose()
+                        m_fPreview = Nothing
+                    End If
                 End If
-            End If
-            If Not m_fPreview Is Nothing Then
-                m_fPreview.pnlIndexProgress.Visible = False
-                m_fPreview.pnlProgress.Visible = False
-            End If
+                If Not m_fPreview Is Nothing Then
+                    m_fPreview.pnlIndexProgress.Visible = False
+                    m_fPreview.pnlProgress.Visible = False
+                End If
 
-            ' Memory Leak
-            If OutputType = Main.enOutputType.otPrint Then
-                If Not m_fPreview Is Nothing Then
-                    m_fPreview.cmdClose.Text = "&Close"
-                    m_fPreview.Close()
-                    m_fPreview.Dispose()
-                    m_fPreview = Nothing
+                ' Memory Leak
+                If OutputType = Main.enOutputType.otPrint Then
+                    If Not m_fPreview Is Nothing Then
+                        m_fPreview.cmdClose.Text = "&Close"
+                        m_fPreview.Close()
+                        m_fPreview.Dispose()
+                        m_fPreview = Nothing
+                    End If
                 End If
+                ' Resetting these lets the next operation start, because the check at the top refuses
+                ' to run while g_CurrentOperation is set.
+                g_ExportFile = ""
+                g_fCancelPrinting = False
+                g_CurrentPrintingMode = enPrinting.PRINTING_NOTHING
+                g_CurrentOperation = enOperations.NO_OPERATION
             End If
-            ' Resetting these lets the next operation start, because the check at the top refuses
-            ' to run while g_CurrentOperation is set.
-            g_ExportFile = ""
-            g_fCancelPrinting = False
-            g_CurrentPrintingMode = enPrinting.PRINTING_NOTHING
-            g_CurrentOperation = enOperations.NO_OPERATION
         End Try
 ExitSub:
     End Sub
@@ -2350,13 +2355,13 @@ ExitSub:
                         If System.IO.File.Exists(g_objOptions.CoverSheetFileName) Then
 
                             ' Read as plain text for the .txt case. The same file is also loaded
-                            ' into the RichTextBox for the .rtf case.
+                            ' into the RichTextBox, as plain text when it is a .txt file.
                             FileOpen(1, g_objOptions.CoverSheetFileName, OpenMode.Input)
                             strLine = InputString(1, CType(FileLen(g_objOptions.CoverSheetFileName), Integer))
                             FileClose(1)
 
                             ' Test for RTF
-                            rtb.LoadFile(g_objOptions.CoverSheetFileName)
+                            rtb.LoadFile(g_objOptions.CoverSheetFileName, If(Main.EndsWith(g_objOptions.CoverSheetFileName, ".txt"), RichTextBoxStreamType.PlainText, RichTextBoxStreamType.RichText))
 
                             rtfReplace(rtb, "<Solution Name>", Main.ParsePath(CType(g_CurrentSolution.FullName, String), Main.ParseParts.FileNameBase))
                             rtfReplace(rtb, "<Project Name>", g_CurrentProject.Name)
@@ -2575,8 +2580,11 @@ ExitSub:
             If ProjectItem Is Nothing Then
                 Exit Sub
             End If
-            ' Items without a code model produce nothing.
+            ' Items without a code model produce nothing; a folder's own items are output instead.
             If ProjectItem.FileCodeModel Is Nothing Then
+                For Each oItem As EnvDTE.ProjectItem In ProjectItem.ProjectItems
+                    OutputProjectItem(oItem)
+                Next
                 Exit Sub
             Else
                 CodeElements = ProjectItem.FileCodeModel.CodeElements
@@ -3256,6 +3264,9 @@ ExitSub:
                     Case Else
                 End Select
                 .CurrentY = .CurrentY + bpPicture.Height
+                ' The page holds its own copy, so the file is released here.
+                bpPicture.Image.Dispose()
+                bpPicture.Dispose()
                 ' Setting CurrentLine above 1 marks the page as used, so a following
                 ' NewPage(False) still breaks.
                 .CurrentLine = 2
@@ -3273,11 +3284,11 @@ ExitSub:
                     rtb = New System.Windows.Forms.RichTextBox
                     pb = New System.Windows.Forms.PictureBox
                     pb.Image = System.Drawing.Image.FromFile(sPicFile)
-                    ' Embedding goes through the clipboard: the picture box is placed on it and
+                    ' Embedding goes through the clipboard: the picture is placed on it and
                     ' pasted into a RichTextBox whose RTF is exported. The clipboard's previous
                     ' contents are replaced.
-                    System.Windows.Forms.Clipboard.SetDataObject(pb)
-                    rtb.Paste(System.Windows.Forms.Clipboard.GetDataObject())
+                    System.Windows.Forms.Clipboard.SetDataObject(pb.Image)
+                    rtb.Paste()
                     rtb.SelectionIndent = CType(.IndentLeft, Integer)
                     Select Case g_objOptions.bmAlignment
                         Case enFormBitmapsAlignments.ALIGN_LEFT
@@ -3491,7 +3502,11 @@ ExitSub:
             rowText = Project.UniqueName & vbNewLine
 
             For Each objProp In Properties
-                .AddColumns(objProp.Name, (CType(objProp.Value, System.Object).ToString), (CType(objProp.Value, System.Object).GetType.ToString))
+                ' A property without a value is listed empty; one that cannot be read is left out.
+                Try
+                    .AddColumns(objProp.Name, Convert.ToString(objProp.Value), If(objProp.Value Is Nothing, "", objProp.Value.GetType.ToString))
+                Catch
+                End Try
             Next
 
             .PrintGrid("ProjectInformation", 1)
@@ -3575,10 +3590,15 @@ ExitSub:
             .AddColumns("Name", "Filename", "Lines")
 
             Dim projItm As EnvDTE.ProjectItem
+            ' A folder's own items are added to the end of this list while it is walked.
+            Dim colItems As New Collection
 
             m_TotalLineCount = 0
 
             For Each projItm In Project.ProjectItems
+                colItems.Add(projItm)
+            Next
+            For Each projItm In colItems
                 ' Items without a code model are not listed.
                 If Not projItm.FileCodeModel Is Nothing Then
                     Elements = projItm.FileCodeModel.CodeElements
@@ -3593,6 +3613,10 @@ ExitSub:
                     .AddColumns(projItm.Name, projItm.FileNames(0), CType(TotalCodeLinesInProjectItem, String))
 
                     m_TotalLineCount = m_TotalLineCount + TotalCodeLinesInProjectItem
+                Else
+                    For Each oItem As EnvDTE.ProjectItem In projItm.ProjectItems
+                        colItems.Add(oItem)
+                    Next
                 End If
             Next
 
@@ -3656,8 +3680,8 @@ ExitSub:
     End Sub
 
     Friend Sub Dispose() Implements System.IDisposable.Dispose
-        ' m_fPreview is Nothing after a run that printed or produced no output.
-        Me.m_fPreview.Dispose()
+        ' m_fPreview is Nothing after a run that printed or produced no output, and before any run.
+        If Not Me.m_fPreview Is Nothing Then Me.m_fPreview.Dispose()
         Me.m_fPreview = Nothing
     End Sub
 

@@ -13,6 +13,12 @@ Friend Class clsDrawConnections
     ''' </summary>
     Private m_ConnectionStack(200) As clsConnection
 	Private m_TOS As Integer
+    ''' <summary>
+    ''' Set when a Property was pushed: when its next statement is no Get or Set, it is auto-implemented and
+    ''' has no End Property. Members declared inside an Interface have no End either.
+    ''' </summary>
+    Private m_PropertyOpened As Boolean
+    Private m_InInterface As Boolean
 
 	'------------------------------------------------------------------------
 	' Purpose: Initialise the object
@@ -99,7 +105,15 @@ Friend Class clsDrawConnections
             End If
 
 ProcessStatement:
+            justProcessed = False
             l_sourceSegment = Trim(l_statements(l_statementCount))
+
+            If m_PropertyOpened Then
+                m_PropertyOpened = False
+                If Not Regex.IsMatch(l_sourceSegment, "^((Private|Protected|Friend|Public)\s+)*(Get|Set)\b", RegexOptions.IgnoreCase) Then PopKeyword()
+            End If
+            If Regex.IsMatch(l_sourceSegment, "^\s*([A-Z0-9<>(). ])*Interface [A-Z]", RegexOptions.IgnoreCase) Then m_InInterface = True
+            If Main.StartsWith(l_sourceSegment, "End Interface") Then m_InInterface = False
 
             ' Group 2 captures the block keyword of a declaration, allowing leading modifiers made
             ' of letters, digits, dots, brackets and spaces, as in 'Public Shared Function
@@ -112,13 +126,15 @@ ProcessStatement:
                 If objMatch.Groups.Count > 1 Then
                     objGroup = objMatch.Groups(0)
                     szValue = objGroup.Value
-                    ' Declare and Delegate lines have no closing End, so they must not open a
-                    ' connection.
+                    ' Declare, Delegate, MustOverride and interface member lines have no closing
+                    ' End, so they must not open a connection.
                     If (InStr(szValue, "Declare ") = 0) And _
                        (InStr(szValue, "Delegate Sub") = 0) And _
-                       (InStr(szValue, "Delegate Function") = 0) Then
+                       (InStr(szValue, "Delegate Function") = 0) And _
+                       (InStr(szValue, "MustOverride ") = 0) And Not m_InInterface Then
                         objGroup = objMatch.Groups(2)
                         PushKeyword((objGroup.Value), True, False, False)
+                        m_PropertyOpened = (objGroup.Value = "Property")
                         justProcessed = True
                     End If
                 End If
@@ -266,6 +282,8 @@ ProcessStatement:
                 Width = .TextWidth("W") * 3 / 4
 
                 For Index = 0 To m_TOS
+                    ' A Case's Unstack may have popped the entries above it.
+                    If Index > m_TOS Then Exit For
                     ThisConn = m_ConnectionStack(Index)
                     If ThisConn.isStartKeyword Then
                         ' xPos is stored relative to the left margin, so X1 is added back here; Y
@@ -370,6 +388,8 @@ ProcessStatement:
                 PopKeyword()
             Next ctr
             m_TOS = -1
+            m_PropertyOpened = False
+            m_InInterface = False
 
         Catch l_ex As System.Exception
             ShowError(l_ex, szFn)

@@ -113,7 +113,7 @@ ErrorHandler:
 
 		With m_vsprinter
 			For ctr = LBound(l_widths) To UBound(l_widths)
-				count = count + CLng(l_widths(ctr))
+				count = count + CDbl(l_widths(ctr))
 			Next ctr
 
 			.GetMargins()
@@ -148,7 +148,7 @@ ErrorHandler:
 		Dim l_hdr As String
 
 		For Each l_item In colHeaders
-			l_hdr = l_hdr + l_item + vbTab
+			l_hdr = l_hdr & l_item & vbTab
 		Next l_item
 
 		m_hdr = FinaliseRow(l_hdr)
@@ -193,9 +193,9 @@ ErrorHandler:
 
 		On Error GoTo ErrorHandler
 
-		' Drops the trailing tab and ends the row; a buffer of two characters or fewer becomes an
+		' Drops the trailing tab and ends the row; a buffer of one character or none becomes an
 		' empty row.
-		If Len(szBuffer) > 2 Then
+		If Len(szBuffer) > 1 Then
 			FinaliseRow = Mid(szBuffer, 1, Len(szBuffer) - 1) & vbCr
 		Else
 			FinaliseRow = vbCr

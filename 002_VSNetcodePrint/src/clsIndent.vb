@@ -10,6 +10,13 @@ Friend Class clsIndent
     ''' The level is carried between calls, so reset it through ResetIndentation before each file.
     ''' </summary>
     Private m_Indentation As Double
+    ''' <summary>
+    ''' Set when a Property declaration raised the level: when its next statement is no Get or Set, it is
+    ''' auto-implemented, has no End Property, and the level is lowered again. Members declared inside an
+    ''' Interface raise no level.
+    ''' </summary>
+    Private m_PropertyOpened As Boolean
+    Private m_InInterface As Boolean
 
 
     Public Function getIndentation(ByVal SourceLine As String, ByVal Tokens() As String) As Double
@@ -31,6 +38,13 @@ Friend Class clsIndent
         Try
             g_objTrace.SetContext(COMPONENT_NAME, "IndentVBStatement")
 
+            If m_PropertyOpened Then
+                m_PropertyOpened = False
+                If Not Regex.IsMatch(SourceLine, "^\s*((Private|Protected|Friend|Public)\s+)*(Get|Set)\b", RegexOptions.IgnoreCase) Then m_Indentation = m_Indentation - 1
+            End If
+            If Regex.IsMatch(SourceLine, "^\s*([A-Z0-9<>(). ])*Interface [A-Z]", RegexOptions.IgnoreCase) Then m_InInterface = True
+            If Main.StartsWith(LTrim(SourceLine), "End Interface") Then m_InInterface = False
+
             ' Declaration lines, e.g. "Public Sub Foo()". "End Sub" has no name after it, so it
             ' falls through to the keyword table.
             reg = "(?im)^\s*([A-Z0-9<>(). ])*(Sub|Function|Class|Module|Enum|Property|Declare|Structure) [A-Z]\w*"
@@ -41,12 +55,13 @@ Friend Class clsIndent
                     GroupX = matchX.Groups(0)
                     CaptureX = GroupX.Value
                     If (InStr(CaptureX, "Declare ") > 0) Or (InStr(CaptureX, "Delegate Sub") > 0) _
-                            Or (InStr(CaptureX, "Delegate Function") > 0) Then
+                            Or (InStr(CaptureX, "Delegate Function") > 0) Or (InStr(CaptureX, "MustOverride ") > 0) Or m_InInterface Then
                         Return m_Indentation
                     Else
                         ' The declaration prints at the current level and its body one deeper.
                         getIndentation = m_Indentation
                         m_Indentation = m_Indentation + 1
+                        m_PropertyOpened = (matchX.Groups(2).Value = "Property")
                         bIndentLevel = True
                         Exit Function
                     End If
@@ -113,6 +128,8 @@ Friend Class clsIndent
     Public WriteOnly Property ResetIndentation() As Double
         Set(ByVal Value As Double)
             m_Indentation = Value
+            m_PropertyOpened = False
+            m_InInterface = False
         End Set
     End Property
 End Class

@@ -172,7 +172,7 @@ Friend Class clsKeywords
 ' Every GoTo lands here, past the Add, so a rejected node is left out of the table.
 NextRec:
                     Catch ex As Exception
-                        Debug.WriteLine("Duplicate keyword - " & node.Attributes(0).Value)
+                        Debug.WriteLine("Keyword not loaded - " & ex.Message)
                     End Try
 
                 Next node

@@ -295,6 +295,7 @@ Friend Class clsMenu
         Dim frmAbout As New frmAbout
 
         frmAbout.ShowDialog()
+        frmAbout.Dispose()
 
     End Sub
 

@@ -619,7 +619,7 @@ Friend Class clsOptions
                 If .Size <= 0 Or .Size >= 72 Then .Size = 8
 
                 szDetail = "Read font Color option for " & Keyword
-                szValue = ReadOption(szKey, "Color", "128,0,0")
+                szValue = ReadOption(szKey, "Color", FontColor.R & "," & FontColor.G & "," & FontColor.B)
                 lpArray = Split(szValue, ",")
                 ' Same "R,G,B" format as the line color. Coral, for example, is saved as
                 ' "255,127,80". A malformed value throws and leaves the rest of this font unread.

@@ -223,10 +223,10 @@ Partial Friend Class frmExport
             ' format not listed keeps the previous index.
             Select Case Main.g_objOptions.ExportFormat
 
-                Case Main.ExportFormatSettings.vpxHTML
+                Case Main.ExportFormatSettings.vpxDHTML
                     .FilterIndex = 3
 
-                Case Main.ExportFormatSettings.vpxPagedHTML
+                Case Main.ExportFormatSettings.vpxPagedDHMTL
                     .FilterIndex = 3
 
                 Case Main.ExportFormatSettings.vpxRTF

@@ -416,6 +416,7 @@ Public Class frmPreview
 
             cmdPrint.Enabled = True
         Catch oException As Exception
+            cmdPrint.Enabled = True
             ShowError(oException, Context)
         End Try
     End Sub
@@ -516,6 +517,8 @@ Public Class frmPreview
     '*******************************************************************************
     Private Sub vsPrinter_AfterUserZoom(ByVal sender As Object, ByVal e As System.EventArgs) Handles vsPrinter.AfterUserZoom
         '*******************************************************************************
+        ' Kept first, as selecting Percentage applies the saved zoom.
+        g_objOptions.Zoom = vsPrinter.Zoom
         cmbZoomMode.SelectedIndex = 0
         With cmbZoom
             .Text = CStr(vsPrinter.Zoom) & "%"
@@ -718,19 +721,21 @@ Public Class frmPreview
                         Dim TextWidth As Long
 
                         Try
+                            ' The image of the page before is released once the new one is loaded.
+                            Dim oPreviousImage As Drawing.Image = picWaterMark.Image
                             picWaterMark.Image = Drawing.Image.FromFile(g_objOptions.WatermarkBitmapFile)
+                            If Not oPreviousImage Is Nothing Then oPreviousImage.Dispose()
 
+                            With g_vsPrinter
+                                .DrawPicture(picWaterMark, (.PageWidth - picWaterMark.Width) / 2, (.PageHeight - picWaterMark.Height) / 2)
+                            End With
+
+                        Catch
+                            ' A missing or unreadable file: its name is printed instead.
                             With g_vsPrinter
                                 Message = WATERMARK_TEXT & " File name ='" & g_objOptions.WatermarkBitmapFile & "'"
                                 TextWidth = .TextWidth(Message)
                                 .TextBox(Message, (.PageWidth - TextWidth) / 2, (.PageHeight - picWaterMark.Height) / 2, TextWidth, .TextHeight("A"), True)
-                            End With
-
-                        Catch
-                            'Only way it fails is if the file is there but it is corrupt
-                            'and yes i know it is impossible to correct this
-                            With g_vsPrinter
-                                .DrawPicture(picWaterMark, (.PageWidth - picWaterMark.Width) / 2, (.PageHeight - picWaterMark.Height) / 2)
                             End With
                         End Try
                     End If

@@ -48,14 +48,6 @@ Public Class clsDTE
         End Get
     End Property
 
-    ''' <summary>Read late-bound by the add-in: the active project, whose BuildFileName is its project file.</summary>
-    Public ReadOnly Property ActiveVBProject As Object
-        Get
-            Dim aProjects() As Object = CType(ActiveSolutionProjects, Object())
-            Return If(aProjects.Length > 0, aProjects(0), Solution.Item(1))
-        End Get
-    End Property
-
     ''' <summary>Only the Basic text editor's settings page, with the editor's tab and indent sizes.</summary>
     ReadOnly Property Properties(ByVal Category As String, ByVal Page As String) As Properties Implements DTE.Properties
         Get

@@ -88,9 +88,7 @@ Public Class frmHost
         For Each oProject As clsProject In oSolution.Projects
             Dim oProjectNode As TreeNode = oSolutionNode.Nodes.Add(oProject.Name)
             oProjectNode.Tag = oProject
-            For Each oItem As clsProjectItem In oProject.ProjectItems
-                oProjectNode.Nodes.Add(oItem.Name).Tag = oItem
-            Next
+            AddItemNodes(oProjectNode, oProject.ProjectItems)
         Next
         trvSolution.ExpandAll()
     End Sub
@@ -150,14 +148,22 @@ Public Class frmHost
         MyBase.OnFormClosing(e)
     End Sub
 
+    ''' <summary>A node for each item, with a folder's own items under its node.</summary>
+    Private Sub AddItemNodes(ByVal oParent As TreeNode, ByVal colItems As EnvDTE.ProjectItems)
+        For Each oItem As clsProjectItem In colItems
+            Dim oNode As TreeNode = oParent.Nodes.Add(oItem.Name)
+            oNode.Tag = oItem
+            AddItemNodes(oNode, oItem.ProjectItems)
+        Next
+    End Sub
+
     ''' <summary>Opens a file in the editor (a solution item or any file; relative to the solution folder) as the active document.</summary>
     Public Sub OpenFile(ByVal sPath As String)
         Dim sFile As String = LocalPath(Path.Combine(CType(m_oDTE.Solution, clsSolution).m_sFolder, sPath.Replace("\", Path.DirectorySeparatorChar)))
         Dim oItem As clsProjectItem = Nothing
-        For Each oProject As clsProject In m_oDTE.Solution.Projects
-            For Each oProjectItem As clsProjectItem In oProject.ProjectItems
-                If String.Equals(oProjectItem.m_sPath, sFile, StringComparison.OrdinalIgnoreCase) Then oItem = oProjectItem
-            Next
+        For Each oNode As TreeNode In AllNodes(trvSolution.Nodes)
+            Dim oProjectItem As clsProjectItem = TryCast(oNode.Tag, clsProjectItem)
+            If oProjectItem IsNot Nothing AndAlso String.Equals(oProjectItem.m_sPath, sFile, StringComparison.OrdinalIgnoreCase) Then oItem = oProjectItem
         Next
         Dim oBuffer As clsFileCodeModel = If(oItem Is Nothing, New clsFileCodeModel(Nothing, sFile), oItem.Buffer())
         txtEditor.Lines = oBuffer.m_aLines
@@ -249,7 +255,7 @@ Public Class frmHost
 
     Private Sub trvSolution_NodeMouseDoubleClick(ByVal sender As Object, ByVal e As TreeNodeMouseClickEventArgs) Handles trvSolution.NodeMouseDoubleClick
         Try
-            If TypeOf e.Node.Tag Is clsProjectItem Then OpenFile(CType(e.Node.Tag, clsProjectItem).m_sPath)
+            If TypeOf e.Node.Tag Is clsProjectItem AndAlso File.Exists(CType(e.Node.Tag, clsProjectItem).m_sPath) Then OpenFile(CType(e.Node.Tag, clsProjectItem).m_sPath)
         Catch ex As Exception
             ShowError(ex, e.Node.Text)
         End Try

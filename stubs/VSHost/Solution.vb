@@ -1,5 +1,5 @@
 ' Stand-in for Visual Studio's solution model (EnvDTE, VSLangProj) over a folder: every *.vbproj under it is a VB
-' project, the files in its folder its items, its properties and references read from the project file. Paths are
+' project, the files and folders in its folder its items (a folder holds its own), its properties and references read from the project file. Paths are
 ' reported Windows-style, as Visual Studio reports them. Members the add-in never calls throw NotImplementedException
 ' or are plain properties left empty.
 Imports System.IO
@@ -117,15 +117,9 @@ Public Class clsProject
         ProjectItems = New clsProjectItems(Me, colFiles)
     End Sub
 
-    ''' <summary>Read late-bound by the add-in (through DTE.ActiveVBProject): the project file.</summary>
-    Public ReadOnly Property BuildFileName As String
-        Get
-            Return FullName
-        End Get
-    End Property
-
-    ''' <summary>The project's files: all files under its folder but bin, obj, hidden folders and folders of other projects.</summary>
-    Private Sub AddFiles(ByVal colFiles As List(Of String), ByVal sFolder As String, ByVal bProjectFolder As Boolean)
+    ''' <summary>The files and folders of a project's folder (or of a folder in it), but bin, obj, hidden folders and folders of
+    ''' other projects; a folder is an item that holds its own.</summary>
+    Friend Shared Sub AddFiles(ByVal colFiles As List(Of String), ByVal sFolder As String, ByVal bProjectFolder As Boolean)
         Dim aFiles() As String = Directory.GetFiles(sFolder)
         Dim aFolders() As String = Directory.GetDirectories(sFolder)
         If Not bProjectFolder AndAlso Directory.GetFiles(sFolder, "*.vbproj").Length > 0 Then Exit Sub
@@ -140,7 +134,7 @@ Public Class clsProject
         For Each sSubFolder As String In aFolders
             Select Case LCase(Path.GetFileName(sSubFolder))
                 Case "bin", "obj"
-                Case Else : If Not Path.GetFileName(sSubFolder).StartsWith(".") Then AddFiles(colFiles, sSubFolder, False)
+                Case Else : If Not Path.GetFileName(sSubFolder).StartsWith(".") AndAlso Directory.GetFiles(sSubFolder, "*.vbproj").Length = 0 Then colFiles.Add(sSubFolder)
             End Select
         Next
     End Sub
@@ -196,7 +190,7 @@ Public Class clsProjectItems
         Throw NI() : End Function : ReadOnly Property Kind As String Implements ProjectItems.Kind
 End Class
 
-''' <summary>A file of a project; a .vb file has a code model.</summary>
+''' <summary>A file of a project, or a folder with its own items; a .vb file has a code model.</summary>
 Public Class clsProjectItem
     Implements ProjectItem
     Friend m_sPath As String
@@ -205,6 +199,12 @@ Public Class clsProjectItem
     Friend Sub New(ByVal oCollection As ProjectItems, ByVal sPath As String)
         Collection = oCollection : ContainingProject = oCollection.ContainingProject : DTE = oCollection.DTE
         m_sPath = sPath : Name = Path.GetFileName(sPath) : FileCount = 1 : Kind = "{6BB5F8EE-4483-11D3-8BCF-00C04F8EC28C}"
+        Dim colFiles As New List(Of String)
+        If Directory.Exists(sPath) Then
+            Kind = "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}"
+            clsProject.AddFiles(colFiles, sPath, False)
+        End If
+        ProjectItems = New clsProjectItems(ContainingProject, colFiles)
     End Sub
 
     ''' <summary>The file's text and code model, read when first asked for.</summary>
