@@ -2356,9 +2356,7 @@ ExitSub:
 
                             ' Read as plain text for the .txt case. The same file is also loaded
                             ' into the RichTextBox, as plain text when it is a .txt file.
-                            FileOpen(1, g_objOptions.CoverSheetFileName, OpenMode.Input)
-                            strLine = InputString(1, CType(FileLen(g_objOptions.CoverSheetFileName), Integer))
-                            FileClose(1)
+                            strLine = System.IO.File.ReadAllText(g_objOptions.CoverSheetFileName, System.Text.Encoding.Default)
 
                             ' Test for RTF
                             rtb.LoadFile(g_objOptions.CoverSheetFileName, If(Main.EndsWith(g_objOptions.CoverSheetFileName, ".txt"), RichTextBoxStreamType.PlainText, RichTextBoxStreamType.RichText))
@@ -2430,13 +2428,13 @@ ExitSub:
 
     ''' <summary>
     ''' Replaces each &lt;NAME&gt; in the RichTextBox with Environ(NAME). Empty &lt;&gt; pairs are
-    ''' skipped by moving on one character. The search starts at index 1.
+    ''' skipped by moving on one character.
     ''' </summary>
     Friend Sub rtfReplaceEnvironmentVariables(ByRef ctrl As System.Windows.Forms.RichTextBox)
         Dim fFound As Boolean = True
         Dim iStart As Integer
         Dim iEnd As Integer
-        iStart = 1
+        iStart = 0
         Dim strBuffer As String
         Do While fFound
             iStart = ctrl.Find("<", iStart, System.Windows.Forms.RichTextBoxFinds.None)
@@ -2470,14 +2468,15 @@ ExitSub:
     End Sub
 
     ''' <summary>
-    ''' Replaces every occurrence. Find selects each match, so setting SelectedText overwrites it.
+    ''' Replaces every occurrence. Each match is selected (Mono's Find selects none), so setting SelectedText overwrites it.
     ''' The loop ends only when Find returns -1, so ReplaceString must not contain FindString.
     ''' </summary>
     Private Sub rtfReplace(ByRef ctrl As System.Windows.Forms.RichTextBox, ByVal FindString As String, ByVal ReplaceString As String)
         Dim lngLocation As Long = 1
-        Do While lngLocation > 0
+        Do While lngLocation >= 0
             lngLocation = ctrl.Find(FindString, System.Windows.Forms.RichTextBoxFinds.None)
             If lngLocation >= 0 Then
+                ctrl.Select(CType(lngLocation, Integer), Len(FindString))
                 ctrl.SelectedText = ReplaceString
             End If
         Loop
