@@ -32,7 +32,7 @@ Friend Module AddinTestHost
 
     ''' <summary>Puts the shipped options back beside the add-in.</summary>
     Friend Sub RestoreOptions()
-        File.Copy(Path.Combine(RepoFolder, "002_VSNetcodePrint/src/config/options.xml"), OptionsFile, True)
+        File.Copy(Path.Combine(RepoFolder, "VSNetcodePrint/src/config/options.xml"), OptionsFile, True)
     End Sub
 
     ''' <summary>The host with the add-in connected; started on first use.</summary>
