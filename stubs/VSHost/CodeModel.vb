@@ -85,25 +85,25 @@ Public Class clsFileCodeModel
         CType(If(colOpen.Count > 0, colOpen.Peek()(4), CodeElements), clsCodeElements).Add(oElement)
     End Sub
     Function AddNamespace(Name As String, Optional Position As Object = Nothing) As CodeNamespace Implements FileCodeModel.AddNamespace
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddClass(Name As String, Optional Position As Object = Nothing, Optional Bases As Object = Nothing, Optional ImplementedInterfaces As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeClass Implements FileCodeModel.AddClass
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddInterface(Name As String, Optional Position As Object = Nothing, Optional Bases As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeInterface Implements FileCodeModel.AddInterface
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddFunction(Name As String, Kind As vsCMFunction, [Type] As Object, Optional Position As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeFunction Implements FileCodeModel.AddFunction
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddVariable(Name As String, [Type] As Object, Optional Position As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeVariable Implements FileCodeModel.AddVariable
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddAttribute(Name As String, Value As String, Optional Position As Object = Nothing) As CodeAttribute Implements FileCodeModel.AddAttribute
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddStruct(Name As String, Optional Position As Object = Nothing, Optional Bases As Object = Nothing, Optional ImplementedInterfaces As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeStruct Implements FileCodeModel.AddStruct
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddEnum(Name As String, Optional Position As Object = Nothing, Optional Bases As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeEnum Implements FileCodeModel.AddEnum
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddDelegate(Name As String, [Type] As Object, Optional Position As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeDelegate Implements FileCodeModel.AddDelegate
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub Remove(Element As Object) Implements FileCodeModel.Remove
-        Throw NI() : End Sub : ReadOnly Property Language As String Implements FileCodeModel.Language
+        Throw NotImplemented() : End Sub : ReadOnly Property Language As String Implements FileCodeModel.Language
 End Class
 
 Public Class clsCodeElements
@@ -128,9 +128,9 @@ Public Class clsCodeElements
         Return m_colElements.GetEnumerator()
     End Function
     Sub Reserved1(Element As Object) Implements CodeElements.Reserved1
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function CreateUniqueID(Prefix As String, ByRef NewName As String) As Boolean Implements CodeElements.CreateUniqueID
-        Throw NI() : End Function : ReadOnly Property DTE As DTE Implements CodeElements.DTE : ReadOnly Property Parent As Object Implements CodeElements.Parent
+        Throw NotImplemented() : End Function : ReadOnly Property DTE As DTE Implements CodeElements.DTE : ReadOnly Property Parent As Object Implements CodeElements.Parent
 End Class
 
 Public Class clsCodeNamespace
@@ -144,27 +144,27 @@ Public Class clsCodeNamespace
     ReadOnly Property Kind As vsCMElement Implements CodeElement.Kind, CodeNamespace.Kind : ReadOnly Property StartPoint As TextPoint Implements CodeElement.StartPoint, CodeNamespace.StartPoint : ReadOnly Property EndPoint As TextPoint Implements CodeElement.EndPoint, CodeNamespace.EndPoint
     ReadOnly Property Members As CodeElements Implements CodeNamespace.Members, CodeElement.Children, CodeNamespace.Children : ReadOnly Property IsCodeType As Boolean Implements CodeElement.IsCodeType, CodeNamespace.IsCodeType
     Function Unused1(Optional Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeNamespace.GetStartPoint, CodeElement.GetEndPoint, CodeNamespace.GetEndPoint
-        Throw NI() : End Function : ReadOnly Property DTE As DTE Implements CodeElement.DTE, CodeNamespace.DTE : ReadOnly Property Collection As CodeElements Implements CodeElement.Collection, CodeNamespace.Collection
+        Throw NotImplemented() : End Function : ReadOnly Property DTE As DTE Implements CodeElement.DTE, CodeNamespace.DTE : ReadOnly Property Collection As CodeElements Implements CodeElement.Collection, CodeNamespace.Collection
     ReadOnly Property InfoLocation As vsCMInfoLocation Implements CodeElement.InfoLocation, CodeNamespace.InfoLocation
     ReadOnly Property Unused2 As String Implements CodeElement.Language, CodeNamespace.Language, CodeElement.ExtenderCATID, CodeNamespace.ExtenderCATID
     ReadOnly Property Unused3 As Object Implements CodeElement.ExtenderNames, CodeNamespace.ExtenderNames, CodeNamespace.Parent
     ReadOnly Property Extender(ExtenderName As String) As Object Implements CodeElement.Extender, CodeNamespace.Extender
         Get
-            Throw NI() : End Get : End Property
+            Throw NotImplemented() : End Get : End Property
     Function AddNamespace(Name As String, Optional Position As Object = Nothing) As CodeNamespace Implements CodeNamespace.AddNamespace
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddClass(Name As String, Optional Position As Object = Nothing, Optional Bases As Object = Nothing, Optional ImplementedInterfaces As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeClass Implements CodeNamespace.AddClass
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddInterface(Name As String, Optional Position As Object = Nothing, Optional Bases As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeInterface Implements CodeNamespace.AddInterface
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddStruct(Name As String, Optional Position As Object = Nothing, Optional Bases As Object = Nothing, Optional ImplementedInterfaces As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeStruct Implements CodeNamespace.AddStruct
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddEnum(Name As String, Optional Position As Object = Nothing, Optional Bases As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeEnum Implements CodeNamespace.AddEnum
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddDelegate(Name As String, [Type] As Object, Optional Position As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeDelegate Implements CodeNamespace.AddDelegate
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub Remove(Element As Object) Implements CodeNamespace.Remove
-        Throw NI() : End Sub : Property Unused4 As String Implements CodeNamespace.DocComment, CodeNamespace.Comment
+        Throw NotImplemented() : End Sub : Property Unused4 As String Implements CodeNamespace.DocComment, CodeNamespace.Comment
 End Class
 
 ''' <summary>A Class or a Module (Kind tells which).</summary>
@@ -179,40 +179,40 @@ Public Class clsCodeClass
     ReadOnly Property Kind As vsCMElement Implements CodeElement.Kind, CodeType.Kind, CodeClass.Kind : ReadOnly Property StartPoint As TextPoint Implements CodeElement.StartPoint, CodeType.StartPoint, CodeClass.StartPoint : ReadOnly Property EndPoint As TextPoint Implements CodeElement.EndPoint, CodeType.EndPoint, CodeClass.EndPoint
     ReadOnly Property Members As CodeElements Implements CodeType.Members, CodeClass.Members, CodeElement.Children, CodeType.Children, CodeClass.Children : ReadOnly Property IsCodeType As Boolean Implements CodeElement.IsCodeType, CodeType.IsCodeType, CodeClass.IsCodeType
     Function Unused1(Optional Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeType.GetStartPoint, CodeClass.GetStartPoint, CodeElement.GetEndPoint, CodeType.GetEndPoint, CodeClass.GetEndPoint
-        Throw NI() : End Function : ReadOnly Property DTE As DTE Implements CodeElement.DTE, CodeType.DTE, CodeClass.DTE
+        Throw NotImplemented() : End Function : ReadOnly Property DTE As DTE Implements CodeElement.DTE, CodeType.DTE, CodeClass.DTE
     ReadOnly Property Unused2 As CodeElements Implements CodeElement.Collection, CodeType.Collection, CodeClass.Collection, CodeType.Bases, CodeClass.Bases, CodeType.Attributes, CodeClass.Attributes, CodeType.DerivedTypes, CodeClass.DerivedTypes, CodeClass.ImplementedInterfaces
     ReadOnly Property InfoLocation As vsCMInfoLocation Implements CodeElement.InfoLocation, CodeType.InfoLocation, CodeClass.InfoLocation
     ReadOnly Property Unused3 As String Implements CodeElement.Language, CodeType.Language, CodeClass.Language, CodeElement.ExtenderCATID, CodeType.ExtenderCATID, CodeClass.ExtenderCATID
     ReadOnly Property Unused4 As Object Implements CodeElement.ExtenderNames, CodeType.ExtenderNames, CodeClass.ExtenderNames, CodeType.Parent, CodeClass.Parent
     ReadOnly Property Extender(ExtenderName As String) As Object Implements CodeElement.Extender, CodeType.Extender, CodeClass.Extender
         Get
-            Throw NI() : End Get : End Property
+            Throw NotImplemented() : End Get : End Property
     Function AddBase(Base As Object, Optional Position As Object = Nothing) As CodeElement Implements CodeType.AddBase, CodeClass.AddBase
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddAttribute(Name As String, Value As String, Optional Position As Object = Nothing) As CodeAttribute Implements CodeType.AddAttribute, CodeClass.AddAttribute
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub Unused5(Element As Object) Implements CodeType.RemoveBase, CodeClass.RemoveBase, CodeType.RemoveMember, CodeClass.RemoveMember, CodeClass.RemoveInterface
-        Throw NI() : End Sub : ReadOnly Property [Namespace] As CodeNamespace Implements CodeType.[Namespace], CodeClass.[Namespace] : Property Access As vsCMAccess Implements CodeType.Access, CodeClass.Access
+        Throw NotImplemented() : End Sub : ReadOnly Property [Namespace] As CodeNamespace Implements CodeType.[Namespace], CodeClass.[Namespace] : Property Access As vsCMAccess Implements CodeType.Access, CodeClass.Access
     Property Unused6 As String Implements CodeType.DocComment, CodeClass.DocComment, CodeType.Comment, CodeClass.Comment
     ReadOnly Property IsDerivedFrom(FullName As String) As Boolean Implements CodeType.IsDerivedFrom, CodeClass.IsDerivedFrom
         Get
-            Throw NI() : End Get : End Property
+            Throw NotImplemented() : End Get : End Property
     Function AddImplementedInterface(Base As Object, Optional Position As Object = Nothing) As CodeInterface Implements CodeClass.AddImplementedInterface
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddFunction(Name As String, Kind As vsCMFunction, [Type] As Object, Optional Position As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault, Optional Location As Object = Nothing) As CodeFunction Implements CodeClass.AddFunction
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddVariable(Name As String, [Type] As Object, Optional Position As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault, Optional Location As Object = Nothing) As CodeVariable Implements CodeClass.AddVariable
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddProperty(GetterName As String, PutterName As String, [Type] As Object, Optional Position As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault, Optional Location As Object = Nothing) As CodeProperty Implements CodeClass.AddProperty
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddClass(Name As String, Optional Position As Object = Nothing, Optional Bases As Object = Nothing, Optional ImplementedInterfaces As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeClass Implements CodeClass.AddClass
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddStruct(Name As String, Optional Position As Object = Nothing, Optional Bases As Object = Nothing, Optional ImplementedInterfaces As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeStruct Implements CodeClass.AddStruct
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddEnum(Name As String, Optional Position As Object = Nothing, Optional Bases As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeEnum Implements CodeClass.AddEnum
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddDelegate(Name As String, [Type] As Object, Optional Position As Object = Nothing, Optional Access As vsCMAccess = vsCMAccess.vsCMAccessDefault) As CodeDelegate Implements CodeClass.AddDelegate
-        Throw NI() : End Function : Property IsAbstract As Boolean Implements CodeClass.IsAbstract
+        Throw NotImplemented() : End Function : Property IsAbstract As Boolean Implements CodeClass.IsAbstract
 End Class
 
 ''' <summary>A Structure, Interface or Enum (Kind tells which).</summary>
@@ -227,24 +227,24 @@ Public Class clsCodeType
     ReadOnly Property Kind As vsCMElement Implements CodeElement.Kind, CodeType.Kind : ReadOnly Property StartPoint As TextPoint Implements CodeElement.StartPoint, CodeType.StartPoint : ReadOnly Property EndPoint As TextPoint Implements CodeElement.EndPoint, CodeType.EndPoint
     ReadOnly Property Members As CodeElements Implements CodeType.Members, CodeElement.Children, CodeType.Children : ReadOnly Property IsCodeType As Boolean Implements CodeElement.IsCodeType, CodeType.IsCodeType
     Function Unused1(Optional Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeType.GetStartPoint, CodeElement.GetEndPoint, CodeType.GetEndPoint
-        Throw NI() : End Function : ReadOnly Property DTE As DTE Implements CodeElement.DTE, CodeType.DTE
+        Throw NotImplemented() : End Function : ReadOnly Property DTE As DTE Implements CodeElement.DTE, CodeType.DTE
     ReadOnly Property Unused2 As CodeElements Implements CodeElement.Collection, CodeType.Collection, CodeType.Bases, CodeType.Attributes, CodeType.DerivedTypes
     ReadOnly Property InfoLocation As vsCMInfoLocation Implements CodeElement.InfoLocation, CodeType.InfoLocation
     ReadOnly Property Unused3 As String Implements CodeElement.Language, CodeType.Language, CodeElement.ExtenderCATID, CodeType.ExtenderCATID
     ReadOnly Property Unused4 As Object Implements CodeElement.ExtenderNames, CodeType.ExtenderNames, CodeType.Parent
     ReadOnly Property Extender(ExtenderName As String) As Object Implements CodeElement.Extender, CodeType.Extender
         Get
-            Throw NI() : End Get : End Property
+            Throw NotImplemented() : End Get : End Property
     Function AddBase(Base As Object, Optional Position As Object = Nothing) As CodeElement Implements CodeType.AddBase
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddAttribute(Name As String, Value As String, Optional Position As Object = Nothing) As CodeAttribute Implements CodeType.AddAttribute
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub Unused5(Element As Object) Implements CodeType.RemoveBase, CodeType.RemoveMember
-        Throw NI() : End Sub : ReadOnly Property [Namespace] As CodeNamespace Implements CodeType.[Namespace] : Property Access As vsCMAccess Implements CodeType.Access
+        Throw NotImplemented() : End Sub : ReadOnly Property [Namespace] As CodeNamespace Implements CodeType.[Namespace] : Property Access As vsCMAccess Implements CodeType.Access
     Property Unused6 As String Implements CodeType.DocComment, CodeType.Comment
     ReadOnly Property IsDerivedFrom(FullName As String) As Boolean Implements CodeType.IsDerivedFrom
         Get
-            Throw NI() : End Get : End Property
+            Throw NotImplemented() : End Get : End Property
 End Class
 
 ''' <summary>A Sub or Function.</summary>
@@ -259,23 +259,23 @@ Public Class clsCodeFunction
     ReadOnly Property Kind As vsCMElement Implements CodeElement.Kind, CodeFunction.Kind : ReadOnly Property StartPoint As TextPoint Implements CodeElement.StartPoint, CodeFunction.StartPoint : ReadOnly Property EndPoint As TextPoint Implements CodeElement.EndPoint, CodeFunction.EndPoint
     ReadOnly Property Children As CodeElements Implements CodeElement.Children, CodeFunction.Children : ReadOnly Property IsCodeType As Boolean Implements CodeElement.IsCodeType, CodeFunction.IsCodeType
     Function Unused1(Optional Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeFunction.GetStartPoint, CodeElement.GetEndPoint, CodeFunction.GetEndPoint
-        Throw NI() : End Function : ReadOnly Property DTE As DTE Implements CodeElement.DTE, CodeFunction.DTE
+        Throw NotImplemented() : End Function : ReadOnly Property DTE As DTE Implements CodeElement.DTE, CodeFunction.DTE
     ReadOnly Property Unused2 As CodeElements Implements CodeElement.Collection, CodeFunction.Collection, CodeFunction.Parameters, CodeFunction.[Overloads], CodeFunction.Attributes
     ReadOnly Property InfoLocation As vsCMInfoLocation Implements CodeElement.InfoLocation, CodeFunction.InfoLocation
     ReadOnly Property Unused3 As String Implements CodeElement.Language, CodeFunction.Language, CodeElement.ExtenderCATID, CodeFunction.ExtenderCATID
     ReadOnly Property Unused4 As Object Implements CodeElement.ExtenderNames, CodeFunction.ExtenderNames, CodeFunction.Parent
     ReadOnly Property Extender(ExtenderName As String) As Object Implements CodeElement.Extender, CodeFunction.Extender
         Get
-            Throw NI() : End Get : End Property
+            Throw NotImplemented() : End Get : End Property
     Function AddParameter(Name As String, [Type] As Object, Optional Position As Object = Nothing) As CodeParameter Implements CodeFunction.AddParameter
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddAttribute(Name As String, Value As String, Optional Position As Object = Nothing) As CodeAttribute Implements CodeFunction.AddAttribute
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub RemoveParameter(Element As Object) Implements CodeFunction.RemoveParameter
-        Throw NI() : End Sub : ReadOnly Property FunctionKind As vsCMFunction Implements CodeFunction.FunctionKind
+        Throw NotImplemented() : End Sub : ReadOnly Property FunctionKind As vsCMFunction Implements CodeFunction.FunctionKind
     ReadOnly Property Prototype(Optional Flags As Integer = 0) As String Implements CodeFunction.Prototype
         Get
-            Throw NI() : End Get : End Property : Property [Type] As CodeTypeRef Implements CodeFunction.[Type] : Property Access As vsCMAccess Implements CodeFunction.Access
+            Throw NotImplemented() : End Get : End Property : Property [Type] As CodeTypeRef Implements CodeFunction.[Type] : Property Access As vsCMAccess Implements CodeFunction.Access
     ReadOnly Property IsOverloaded As Boolean Implements CodeFunction.IsOverloaded : Property Unused5 As Boolean Implements CodeFunction.IsShared, CodeFunction.MustImplement, CodeFunction.CanOverride
     Property Unused6 As String Implements CodeFunction.DocComment, CodeFunction.Comment
 End Class
@@ -291,18 +291,18 @@ Public Class clsCodeProperty
     ReadOnly Property Kind As vsCMElement Implements CodeElement.Kind, CodeProperty.Kind : ReadOnly Property StartPoint As TextPoint Implements CodeElement.StartPoint, CodeProperty.StartPoint : ReadOnly Property EndPoint As TextPoint Implements CodeElement.EndPoint, CodeProperty.EndPoint
     ReadOnly Property Children As CodeElements Implements CodeElement.Children, CodeProperty.Children : ReadOnly Property IsCodeType As Boolean Implements CodeElement.IsCodeType, CodeProperty.IsCodeType
     Function Unused1(Optional Part As vsCMPart = vsCMPart.vsCMPartWholeWithAttributes) As TextPoint Implements CodeElement.GetStartPoint, CodeProperty.GetStartPoint, CodeElement.GetEndPoint, CodeProperty.GetEndPoint
-        Throw NI() : End Function : ReadOnly Property DTE As DTE Implements CodeElement.DTE, CodeProperty.DTE
+        Throw NotImplemented() : End Function : ReadOnly Property DTE As DTE Implements CodeElement.DTE, CodeProperty.DTE
     ReadOnly Property Unused2 As CodeElements Implements CodeElement.Collection, CodeProperty.Collection, CodeProperty.Attributes
     ReadOnly Property InfoLocation As vsCMInfoLocation Implements CodeElement.InfoLocation, CodeProperty.InfoLocation
     ReadOnly Property Unused3 As String Implements CodeElement.Language, CodeProperty.Language, CodeElement.ExtenderCATID, CodeProperty.ExtenderCATID
     ReadOnly Property ExtenderNames As Object Implements CodeElement.ExtenderNames, CodeProperty.ExtenderNames
     ReadOnly Property Extender(ExtenderName As String) As Object Implements CodeElement.Extender, CodeProperty.Extender
         Get
-            Throw NI() : End Get : End Property
+            Throw NotImplemented() : End Get : End Property
     Function AddAttribute(Name As String, Value As String, Optional Position As Object = Nothing) As CodeAttribute Implements CodeProperty.AddAttribute
-        Throw NI() : End Function : ReadOnly Property Parent As CodeClass Implements CodeProperty.Parent
+        Throw NotImplemented() : End Function : ReadOnly Property Parent As CodeClass Implements CodeProperty.Parent
     ReadOnly Property Prototype(Optional Flags As Integer = 0) As String Implements CodeProperty.Prototype
         Get
-            Throw NI() : End Get : End Property : Property [Type] As CodeTypeRef Implements CodeProperty.[Type] : Property Unused4 As CodeFunction Implements CodeProperty.Getter, CodeProperty.Setter
+            Throw NotImplemented() : End Get : End Property : Property [Type] As CodeTypeRef Implements CodeProperty.[Type] : Property Unused4 As CodeFunction Implements CodeProperty.Getter, CodeProperty.Setter
     Property Access As vsCMAccess Implements CodeProperty.Access : Property Unused5 As String Implements CodeProperty.DocComment, CodeProperty.Comment
 End Class

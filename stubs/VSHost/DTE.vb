@@ -69,20 +69,20 @@ Public Class clsDTE
         Return New clsProjects(Me, colProjects)
     End Function
     Sub Quit() Implements DTE.Quit
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function OpenFile(ViewKind As String, FileName As String) As Window Implements DTE.OpenFile
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub ExecuteCommand(CommandName As String, Optional CommandArgs As String = "") Implements DTE.ExecuteCommand
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function LaunchWizard(VSZFile As String, ByRef ContextParams As Object()) As wizardResult Implements DTE.LaunchWizard
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function SatelliteDllPath(Path As String, Name As String) As String Implements DTE.SatelliteDllPath
-        Throw NI() : End Function : ReadOnly Property Unused1 As String Implements DTE.Name, DTE.FileName, DTE.Version, DTE.CommandLineArguments, DTE.FullName, DTE.RegistryRoot, DTE.Edition
+        Throw NotImplemented() : End Function : ReadOnly Property Unused1 As String Implements DTE.Name, DTE.FileName, DTE.Version, DTE.CommandLineArguments, DTE.FullName, DTE.RegistryRoot, DTE.Edition
     ReadOnly Property AddIns As AddIns Implements DTE.AddIns : ReadOnly Property Unused2 As Window Implements DTE.MainWindow, DTE.ActiveWindow : Property DisplayMode As vsDisplay Implements DTE.DisplayMode
     ReadOnly Property Commands As Commands Implements DTE.Commands
     ReadOnly Property IsOpenFile(ViewKind As String, FileName As String) As Boolean Implements DTE.IsOpenFile
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property LocaleID As Integer Implements DTE.LocaleID : ReadOnly Property WindowConfigurations As WindowConfigurations Implements DTE.WindowConfigurations
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property LocaleID As Integer Implements DTE.LocaleID : ReadOnly Property WindowConfigurations As WindowConfigurations Implements DTE.WindowConfigurations
     ReadOnly Property Documents As Documents Implements DTE.Documents : ReadOnly Property Globals As Globals Implements DTE.Globals : ReadOnly Property StatusBar As StatusBar Implements DTE.StatusBar
     Property Unused3 As Boolean Implements DTE.UserControl, DTE.SuppressUI : ReadOnly Property ObjectExtenders As ObjectExtenders Implements DTE.ObjectExtenders : ReadOnly Property Find As Find Implements DTE.Find
     ReadOnly Property Mode As vsIDEMode Implements DTE.Mode : ReadOnly Property ItemOperations As ItemOperations Implements DTE.ItemOperations : ReadOnly Property UndoContext As UndoContext Implements DTE.UndoContext
@@ -100,27 +100,27 @@ Public Class clsEvents
         End Get
     End Property
     Function GetObject(Name As String) As Object Implements Events.GetObject
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     ReadOnly Property CommandEvents(Optional Guid As String = "{00000000-0000-0000-0000-000000000000}", Optional ID As Integer = 0) As CommandEvents Implements Events.CommandEvents
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property SelectionEvents As SelectionEvents Implements Events.SelectionEvents : ReadOnly Property SolutionEvents As SolutionEvents Implements Events.SolutionEvents
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property SelectionEvents As SelectionEvents Implements Events.SelectionEvents : ReadOnly Property SolutionEvents As SolutionEvents Implements Events.SolutionEvents
     ReadOnly Property BuildEvents As BuildEvents Implements Events.BuildEvents
     ReadOnly Property WindowEvents(Optional WindowFilter As Window = Nothing) As WindowEvents Implements Events.WindowEvents
         Get
-            Throw NI() : End Get : End Property
+            Throw NotImplemented() : End Get : End Property
     ReadOnly Property OutputWindowEvents(Optional Pane As String = "") As OutputWindowEvents Implements Events.OutputWindowEvents
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property FindEvents As FindEvents Implements Events.FindEvents
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property FindEvents As FindEvents Implements Events.FindEvents
     ReadOnly Property TaskListEvents(Optional Filter As String = "") As TaskListEvents Implements Events.TaskListEvents
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property DTEEvents As DTEEvents Implements Events.DTEEvents
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property DTEEvents As DTEEvents Implements Events.DTEEvents
     ReadOnly Property DocumentEvents(Optional Document As Document = Nothing) As DocumentEvents Implements Events.DocumentEvents
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property Unused1 As ProjectItemsEvents Implements Events.SolutionItemsEvents, Events.MiscFilesEvents
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property Unused1 As ProjectItemsEvents Implements Events.SolutionItemsEvents, Events.MiscFilesEvents
     ReadOnly Property DebuggerEvents As DebuggerEvents Implements Events.DebuggerEvents
     ReadOnly Property TextEditorEvents(Optional TextDocumentFilter As TextDocument = Nothing) As TextEditorEvents Implements Events.TextEditorEvents
         Get
-            Throw NI() : End Get : End Property
+            Throw NotImplemented() : End Get : End Property
 End Class
 
 ''' <summary>Raises Click when its command-bar control is clicked (the control's Execute event).</summary>
@@ -148,7 +148,7 @@ Public Class clsAddIn
     ReadOnly Property DTE As DTE Implements AddIn.DTE : Property [Object] As Object Implements AddIn.[Object] : ReadOnly Property ProgID As String Implements AddIn.ProgID
     ReadOnly Property Guid As String Implements AddIn.Guid : ReadOnly Property Name As String Implements AddIn.Name : Property Connected As Boolean Implements AddIn.Connected
     Sub Remove() Implements AddIn.Remove
-        Throw NI() : End Sub : Property Description As String Implements AddIn.Description : ReadOnly Property Collection As AddIns Implements AddIn.Collection
+        Throw NotImplemented() : End Sub : Property Description As String Implements AddIn.Description : ReadOnly Property Collection As AddIns Implements AddIn.Collection
     ReadOnly Property SatelliteDllPath As String Implements AddIn.SatelliteDllPath
 End Class
 
@@ -190,7 +190,7 @@ Public Class clsWindows
         Return Nothing
     End Function
     Function CreateLinkedWindowFrame(Window1 As Window, Window2 As Window, Link As vsLinkedWindowType) As Window Implements Windows.CreateLinkedWindowFrame
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
 End Class
 
 ''' <summary>A tool window: the add-in's control on a tab page of the host's tool-window area.</summary>
@@ -218,22 +218,22 @@ Public Class clsWindow
         End Set
     End Property
     Sub Unused1() Implements [Window].SetFocus, [Window].Detach, [Window].Activate
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub SetKind(eKind As vsWindowType) Implements [Window].SetKind
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Attach(lWindowHandle As IntPtr) Implements [Window].Attach
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Close(Optional SaveChanges As vsSaveChanges = vsSaveChanges.vsSaveChangesNo) Implements [Window].Close
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub SetSelectionContainer(ByRef Objects As Object()) Implements [Window].SetSelectionContainer
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub SetTabPicture(Picture As Object) Implements [Window].SetTabPicture
-        Throw NI() : End Sub : Property Unused2 As Integer Implements [Window].Left, [Window].Top, [Window].Width, [Window].Height : Property WindowState As vsWindowState Implements [Window].WindowState
+        Throw NotImplemented() : End Sub : Property Unused2 As Integer Implements [Window].Left, [Window].Top, [Window].Width, [Window].Height : Property WindowState As vsWindowState Implements [Window].WindowState
     ReadOnly Property [Type] As vsWindowType Implements [Window].[Type] : ReadOnly Property LinkedWindows As LinkedWindows Implements [Window].LinkedWindows
     ReadOnly Property LinkedWindowFrame As Window Implements [Window].LinkedWindowFrame : ReadOnly Property HWnd As IntPtr Implements [Window].HWnd : ReadOnly Property Kind As String Implements [Window].Kind
     ReadOnly Property DocumentData(Optional bstrWhichData As String = "") As Object Implements [Window].DocumentData
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property ProjectItem As ProjectItem Implements [Window].ProjectItem : ReadOnly Property Project As Project Implements [Window].Project
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property ProjectItem As ProjectItem Implements [Window].ProjectItem : ReadOnly Property Project As Project Implements [Window].Project
     ReadOnly Property Document As Document Implements [Window].Document : ReadOnly Property Selection As Object Implements [Window].Selection
     Property Unused3 As Boolean Implements [Window].Linkable, [Window].IsFloating, [Window].AutoHides : ReadOnly Property ContextAttributes As ContextAttributes Implements [Window].ContextAttributes
 End Class
@@ -277,5 +277,5 @@ Public Class clsSelectedItem
     ReadOnly Property InfoCount As Short Implements SelectedItem.InfoCount
     ReadOnly Property Info(index As Short) As Object Implements SelectedItem.Info
         Get
-            Throw NI() : End Get : End Property
+            Throw NotImplemented() : End Get : End Property
 End Class

@@ -14,25 +14,25 @@ Public Class clsDocument
     ReadOnly Property DTE As DTE Implements Document.DTE : ReadOnly Property ProjectItem As ProjectItem Implements Document.ProjectItem : ReadOnly Property Selection As Object Implements Document.Selection
     ReadOnly Property FullName As String Implements Document.FullName : ReadOnly Property Name As String Implements Document.Name : ReadOnly Property Path As String Implements Document.Path
     Sub Unused1() Implements Document.Activate, Document.PrintOut, Document.ClearBookmarks
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Close(Optional Save As vsSaveChanges = vsSaveChanges.vsSaveChangesPrompt) Implements Document.Close
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function NewWindow() As Window Implements Document.NewWindow
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function Unused2() As Boolean Implements Document.Redo, Document.Undo
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function Save(Optional FileName As String = "") As vsSaveStatus Implements Document.Save
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function [Object](Optional ModelKind As String = "") As Object Implements Document.[Object]
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function MarkText(Pattern As String, Optional Flags As Integer = 0) As Boolean Implements Document.MarkText
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function ReplaceText(FindText As String, sReplaceText As String, Optional Flags As Integer = 0) As Boolean Implements Document.ReplaceText
-        Throw NI() : End Function : ReadOnly Property Unused3 As String Implements Document.Kind, Document.ExtenderCATID, Document.[Type] : ReadOnly Property Collection As Documents Implements Document.Collection
+        Throw NotImplemented() : End Function : ReadOnly Property Unused3 As String Implements Document.Kind, Document.ExtenderCATID, Document.[Type] : ReadOnly Property Collection As Documents Implements Document.Collection
     ReadOnly Property ActiveWindow As Window Implements Document.ActiveWindow : Property Unused4 As Boolean Implements Document.[ReadOnly], Document.Saved : ReadOnly Property Windows As Windows Implements Document.Windows
     ReadOnly Property Extender(ExtenderName As String) As Object Implements Document.Extender
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property ExtenderNames As Object Implements Document.ExtenderNames : ReadOnly Property Unused5 As Integer Implements Document.IndentSize, Document.TabSize
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property ExtenderNames As Object Implements Document.ExtenderNames : ReadOnly Property Unused5 As Integer Implements Document.IndentSize, Document.TabSize
     Property Language As String Implements Document.Language
 End Class
 
@@ -64,50 +64,50 @@ Public Class clsTextSelection
             Return sText.Substring(aSelection(1) - 1, lngEnd - aSelection(1) + 1)
         End Get
         Set(ByVal Value As String)
-            Throw NI() : End Set
+            Throw NotImplemented() : End Set
     End Property
     Sub ChangeCase(How As vsCaseOptions) Implements TextSelection.ChangeCase
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Unused1(Optional Extend As Boolean = False, Optional Count As Integer = 1) Implements TextSelection.CharLeft, TextSelection.CharRight, TextSelection.LineDown, TextSelection.LineUp, TextSelection.WordLeft, TextSelection.WordRight, TextSelection.PageUp, TextSelection.PageDown
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Unused2() Implements TextSelection.ClearBookmark, TextSelection.Collapse, TextSelection.OutlineSection, TextSelection.Copy, TextSelection.Cut, TextSelection.Paste, TextSelection.SetBookmark, TextSelection.SmartFormat, TextSelection.SelectAll, TextSelection.SelectLine, TextSelection.SwapAnchor, TextSelection.Tabify, TextSelection.Untabify, TextSelection.Cancel
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Unused3(Optional Count As Integer = 1) Implements TextSelection.[Delete], TextSelection.DeleteLeft, TextSelection.Indent, TextSelection.Unindent, TextSelection.NewLine, TextSelection.Backspace
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub DeleteWhitespace(Optional Direction As vsWhitespaceOptions = vsWhitespaceOptions.vsWhitespaceOptionsHorizontal) Implements TextSelection.DeleteWhitespace
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Unused4(Optional Extend As Boolean = False) Implements TextSelection.EndOfLine, TextSelection.EndOfDocument, TextSelection.StartOfDocument
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub StartOfLine(Optional Where As vsStartOfLineOptions = vsStartOfLineOptions.vsStartOfLineOptionsFirstColumn, Optional Extend As Boolean = False) Implements TextSelection.StartOfLine
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function FindPattern(Pattern As String, vsFindOptionsValue As Integer, ByRef Tags As TextRanges) As Boolean Implements TextSelection.FindPattern
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function ReplacePattern(Pattern As String, Replace As String, vsFindOptionsValue As Integer, ByRef Tags As TextRanges) As Boolean Implements TextSelection.ReplacePattern
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function FindText(Pattern As String, Optional vsFindOptionsValue As Integer = 0) As Boolean Implements TextSelection.FindText
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function ReplaceText(Pattern As String, Replace As String, Optional vsFindOptionsValue As Integer = 0) As Boolean Implements TextSelection.ReplaceText
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub GotoLine(Line As Integer, Optional [Select] As Boolean = False) Implements TextSelection.GotoLine
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Insert(Text As String, Optional vsInsertFlagsCollapseToEndValue As Integer = 1) Implements TextSelection.Insert
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub InsertFromFile(File As String) Implements TextSelection.InsertFromFile
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub MoveToPoint(Point As TextPoint, Optional Extend As Boolean = False) Implements TextSelection.MoveToPoint
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub MoveToLineAndOffset(Line As Integer, Offset As Integer, Optional Extend As Boolean = False) Implements TextSelection.MoveToLineAndOffset
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub MoveToAbsoluteOffset(Offset As Integer, Optional Extend As Boolean = False) Implements TextSelection.MoveToAbsoluteOffset
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function Unused5() As Boolean Implements TextSelection.NextBookmark, TextSelection.PreviousBookmark
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub PadToColumn(Column As Integer) Implements TextSelection.PadToColumn
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub DestructiveInsert(Text As String) Implements TextSelection.DestructiveInsert
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Unused6(Line As Integer, Column As Integer, Optional Extend As Boolean = False) Implements TextSelection.MoveTo, TextSelection.MoveToDisplayColumn
-        Throw NI() : End Sub : ReadOnly Property Parent As TextDocument Implements TextSelection.Parent
+        Throw NotImplemented() : End Sub : ReadOnly Property Parent As TextDocument Implements TextSelection.Parent
     ReadOnly Property Unused7 As VirtualPoint Implements TextSelection.AnchorPoint, TextSelection.BottomPoint, TextSelection.TopPoint
     ReadOnly Property Unused8 As Integer Implements TextSelection.AnchorColumn, TextSelection.BottomLine, TextSelection.CurrentColumn, TextSelection.CurrentLine, TextSelection.TopLine
     ReadOnly Property Unused9 As Boolean Implements TextSelection.IsEmpty, TextSelection.IsActiveEndGreater : ReadOnly Property TextPane As TextPane Implements TextSelection.TextPane
@@ -157,45 +157,45 @@ Public Class clsEditPoint
         LineCharOffset = If(lngLine > Line, m_oBuffer.m_aLines(Line - 1).Length + 1, lngOffset)
     End Sub
     Function Unused1(Point As TextPoint) As Boolean Implements EditPoint.EqualTo, TextPoint.EqualTo, VirtualPoint.EqualTo, EditPoint.LessThan, TextPoint.LessThan, VirtualPoint.LessThan, EditPoint.GreaterThan, TextPoint.GreaterThan, VirtualPoint.GreaterThan
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function TryToShow(Optional How As vsPaneShowHow = vsPaneShowHow.vsPaneShowCentered, Optional PointOrCount As Object = Nothing) As Boolean Implements EditPoint.TryToShow, TextPoint.TryToShow, VirtualPoint.TryToShow
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub Unused2(Optional Count As Integer = 1) Implements EditPoint.CharLeft, EditPoint.CharRight, EditPoint.WordLeft, EditPoint.WordRight, EditPoint.LineUp, EditPoint.LineDown
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Unused3() Implements EditPoint.EndOfLine, EditPoint.StartOfLine, EditPoint.EndOfDocument, EditPoint.StartOfDocument, EditPoint.SetBookmark, EditPoint.ClearBookmark, EditPoint.Paste
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Unused4(Point As TextPoint) Implements EditPoint.MoveToPoint, EditPoint.SmartFormat
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub MoveToAbsoluteOffset(Offset As Integer) Implements EditPoint.MoveToAbsoluteOffset
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function Unused5() As Boolean Implements EditPoint.NextBookmark, EditPoint.PreviousBookmark
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub PadToColumn(Column As Integer) Implements EditPoint.PadToColumn
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Insert(Text As String) Implements EditPoint.Insert
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub InsertFromFile(File As String) Implements EditPoint.InsertFromFile
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function GetText(PointOrCount As Object) As String Implements EditPoint.GetText
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub Unused6(PointOrCount As Object, Optional Append As Boolean = False) Implements EditPoint.Copy, EditPoint.Cut
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Unused7(PointOrCount As Object) Implements EditPoint.[Delete], EditPoint.OutlineSection
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function [ReadOnly](PointOrCount As Object) As Boolean Implements EditPoint.[ReadOnly]
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function FindPattern(Pattern As String, Optional vsFindOptionsValue As Integer = 0, Optional ByRef EndPoint As EditPoint = Nothing, Optional ByRef Tags As TextRanges = Nothing) As Boolean Implements EditPoint.FindPattern
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function ReplacePattern(Point As TextPoint, Pattern As String, Replace As String, Optional vsFindOptionsValue As Integer = 0, Optional ByRef Tags As TextRanges = Nothing) As Boolean Implements EditPoint.ReplacePattern
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub Unused8(Optional Point As TextPoint = Nothing, Optional Count As Integer = 1) Implements EditPoint.Indent, EditPoint.Unindent
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub ReplaceText(PointOrCount As Object, Text As String, Flags As Integer) Implements EditPoint.ReplaceText
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub ChangeCase(PointOrCount As Object, How As vsCaseOptions) Implements EditPoint.ChangeCase
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub DeleteWhitespace(Optional Direction As vsWhitespaceOptions = vsWhitespaceOptions.vsWhitespaceOptionsHorizontal) Implements EditPoint.DeleteWhitespace
-        Throw NI() : End Sub : ReadOnly Property DTE As DTE Implements EditPoint.DTE, TextPoint.DTE, VirtualPoint.DTE : ReadOnly Property Parent As TextDocument Implements EditPoint.Parent, TextPoint.Parent, VirtualPoint.Parent
+        Throw NotImplemented() : End Sub : ReadOnly Property DTE As DTE Implements EditPoint.DTE, TextPoint.DTE, VirtualPoint.DTE : ReadOnly Property Parent As TextDocument Implements EditPoint.Parent, TextPoint.Parent, VirtualPoint.Parent
     ReadOnly Property Unused9 As Integer Implements EditPoint.AbsoluteCharOffset, TextPoint.AbsoluteCharOffset, VirtualPoint.AbsoluteCharOffset, EditPoint.DisplayColumn, TextPoint.DisplayColumn, VirtualPoint.DisplayColumn, EditPoint.LineLength, TextPoint.LineLength, VirtualPoint.LineLength, VirtualPoint.VirtualCharOffset, VirtualPoint.VirtualDisplayColumn
     ReadOnly Property Unused10 As Boolean Implements EditPoint.AtStartOfDocument, TextPoint.AtStartOfDocument, VirtualPoint.AtStartOfDocument, EditPoint.AtEndOfLine, TextPoint.AtEndOfLine, VirtualPoint.AtEndOfLine, EditPoint.AtStartOfLine, TextPoint.AtStartOfLine, VirtualPoint.AtStartOfLine
 End Class

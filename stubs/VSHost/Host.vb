@@ -42,7 +42,7 @@ Public Module modHost
     End Function
 
     ''' <summary>For the interface members the add-in never calls.</summary>
-    Friend Function NI() As Exception
+    Friend Function NotImplemented() As Exception
         Return New NotImplementedException()
     End Function
 

@@ -43,27 +43,27 @@ Public Class clsSolution
         Return Projects.GetEnumerator()
     End Function
     Sub Unused1(FileName As String) Implements _Solution.SaveAs, _Solution.Open
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function AddFromTemplate(FileName As String, Destination As String, ProjectName As String, Optional Exclusive As Boolean = False) As Project Implements _Solution.AddFromTemplate
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddFromFile(FileName As String, Optional Exclusive As Boolean = False) As Project Implements _Solution.AddFromFile
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub Close(Optional SaveFirst As Boolean = False) Implements _Solution.Close
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Remove(proj As Project) Implements _Solution.Remove
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Create(Destination As String, Name As String) Implements _Solution.Create
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function FindProjectItem(FileName As String) As ProjectItem Implements _Solution.FindProjectItem
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function ProjectItemsTemplatePath(ProjectKind As String) As String Implements _Solution.ProjectItemsTemplatePath
-        Throw NI() : End Function : ReadOnly Property Properties As Properties Implements _Solution.Properties : Property Unused2 As Boolean Implements _Solution.IsDirty, _Solution.Saved
+        Throw NotImplemented() : End Function : ReadOnly Property Properties As Properties Implements _Solution.Properties : Property Unused2 As Boolean Implements _Solution.IsDirty, _Solution.Saved
     ReadOnly Property TemplatePath(ProjectType As String) As String Implements _Solution.TemplatePath
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property Globals As Globals Implements _Solution.Globals : ReadOnly Property AddIns As AddIns Implements _Solution.AddIns
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property Globals As Globals Implements _Solution.Globals : ReadOnly Property AddIns As AddIns Implements _Solution.AddIns
     ReadOnly Property Extender(ExtenderName As String) As Object Implements _Solution.Extender
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property ExtenderNames As Object Implements _Solution.ExtenderNames : ReadOnly Property ExtenderCATID As String Implements _Solution.ExtenderCATID
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property ExtenderNames As Object Implements _Solution.ExtenderNames : ReadOnly Property ExtenderCATID As String Implements _Solution.ExtenderCATID
     ReadOnly Property SolutionBuild As SolutionBuild Implements _Solution.SolutionBuild
 End Class
 
@@ -144,14 +144,14 @@ Public Class clsProject
     ReadOnly Property Collection As Projects Implements Project.Collection : ReadOnly Property ProjectItems As ProjectItems Implements Project.ProjectItems
     ReadOnly Property Properties As Properties Implements Project.Properties : ReadOnly Property [Object] As Object Implements Project.[Object]
     Sub SaveAs(NewFileName As String) Implements Project.SaveAs
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Save(Optional FileName As String = "") Implements Project.Save
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub [Delete]() Implements Project.[Delete]
-        Throw NI() : End Sub : Property Unused1 As Boolean Implements Project.IsDirty, Project.Saved
+        Throw NotImplemented() : End Sub : Property Unused1 As Boolean Implements Project.IsDirty, Project.Saved
     ReadOnly Property Extender(ExtenderName As String) As Object Implements Project.Extender
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property ExtenderNames As Object Implements Project.ExtenderNames : ReadOnly Property ExtenderCATID As String Implements Project.ExtenderCATID
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property ExtenderNames As Object Implements Project.ExtenderNames : ReadOnly Property ExtenderCATID As String Implements Project.ExtenderCATID
     ReadOnly Property ConfigurationManager As ConfigurationManager Implements Project.ConfigurationManager : ReadOnly Property Globals As Globals Implements Project.Globals
     ReadOnly Property ParentProjectItem As ProjectItem Implements Project.ParentProjectItem : ReadOnly Property CodeModel As CodeModel Implements Project.CodeModel
 End Class
@@ -179,15 +179,15 @@ Public Class clsProjectItems
         Return m_colItems.GetEnumerator()
     End Function
     Function AddFromFile(FileName As String) As ProjectItem Implements ProjectItems.AddFromFile
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddFromTemplate(FileName As String, Name As String) As ProjectItem Implements ProjectItems.AddFromTemplate
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddFromDirectory(Directory As String) As ProjectItem Implements ProjectItems.AddFromDirectory
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddFolder(Name As String, Optional Kind As String = "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}") As ProjectItem Implements ProjectItems.AddFolder
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddFromFileCopy(FilePath As String) As ProjectItem Implements ProjectItems.AddFromFileCopy
-        Throw NI() : End Function : ReadOnly Property Kind As String Implements ProjectItems.Kind
+        Throw NotImplemented() : End Function : ReadOnly Property Kind As String Implements ProjectItems.Kind
 End Class
 
 ''' <summary>A file of a project, or a folder with its own items; a .vb file has a code model.</summary>
@@ -229,20 +229,20 @@ Public Class clsProjectItem
         End Get
     End Property
     Function SaveAs(NewFileName As String) As Boolean Implements ProjectItem.SaveAs
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function Open(Optional ViewKind As String = "{00000000-0000-0000-0000-000000000000}") As Window Implements ProjectItem.Open
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub Unused1() Implements ProjectItem.Remove, ProjectItem.ExpandView, ProjectItem.[Delete]
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Save(Optional FileName As String = "") Implements ProjectItem.Save
-        Throw NI() : End Sub : Property Unused2 As Boolean Implements ProjectItem.IsDirty, ProjectItem.Saved : ReadOnly Property Properties As Properties Implements ProjectItem.Properties
+        Throw NotImplemented() : End Sub : Property Unused2 As Boolean Implements ProjectItem.IsDirty, ProjectItem.Saved : ReadOnly Property Properties As Properties Implements ProjectItem.Properties
     ReadOnly Property ProjectItems As ProjectItems Implements ProjectItem.ProjectItems
     ReadOnly Property IsOpen(Optional ViewKind As String = "{FFFFFFFF-FFFF-FFFF-FFFF-FFFFFFFFFFFF}") As Boolean Implements ProjectItem.IsOpen
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property Unused3 As Object Implements ProjectItem.[Object], ProjectItem.ExtenderNames
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property Unused3 As Object Implements ProjectItem.[Object], ProjectItem.ExtenderNames
     ReadOnly Property Extender(ExtenderName As String) As Object Implements ProjectItem.Extender
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property ExtenderCATID As String Implements ProjectItem.ExtenderCATID
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property ExtenderCATID As String Implements ProjectItem.ExtenderCATID
     ReadOnly Property ConfigurationManager As ConfigurationManager Implements ProjectItem.ConfigurationManager : ReadOnly Property Document As Document Implements ProjectItem.Document
     ReadOnly Property SubProject As Project Implements ProjectItem.SubProject
 End Class
@@ -295,9 +295,9 @@ Public Class clsProperty
         Value = lppvReturn : End Sub
     Property IndexedValue(Index1 As Object, Optional Index2 As Object = Nothing, Optional Index3 As Object = Nothing, Optional Index4 As Object = Nothing) As Object Implements [Property].IndexedValue
         Get
-            Throw NI() : End Get
+            Throw NotImplemented() : End Get
         Set(Value As Object)
-            Throw NI() : End Set : End Property : ReadOnly Property NumIndices As Short Implements [Property].NumIndices : ReadOnly Property Application As Object Implements [Property].Application
+            Throw NotImplemented() : End Set : End Property : ReadOnly Property NumIndices As Short Implements [Property].NumIndices : ReadOnly Property Application As Object Implements [Property].Application
     Property [Object] As Object Implements [Property].[Object]
 End Class
 
@@ -310,19 +310,19 @@ Public Class clsVSProject
 
     ReadOnly Property Project As Project Implements VSProject.Project : ReadOnly Property DTE As DTE Implements VSProject.DTE : ReadOnly Property References As References Implements VSProject.References
     Function CreateWebReferencesFolder() As ProjectItem Implements VSProject.CreateWebReferencesFolder
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddWebReference(bstrUrl As String) As ProjectItem Implements VSProject.AddWebReference
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Sub Refresh() Implements VSProject.Refresh
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub CopyProject(bstrDestFolder As String, bstrDestUNCPath As String, copyProjectOption As prjCopyProjectOption, bstrUsername As String, bstrPassword As String) Implements VSProject.CopyProject
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub Exec(command As prjExecCommand, bSuppressUI As Integer, varIn As Object, ByRef pVarOut As Object) Implements VSProject.Exec
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Sub GenerateKeyPairFiles(strPublicPrivateFile As String, Optional strPublicOnlyFile As String = "0") Implements VSProject.GenerateKeyPairFiles
-        Throw NI() : End Sub
+        Throw NotImplemented() : End Sub
     Function GetUniqueFilename(pDispatch As Object, bstrRoot As String, bstrDesiredExt As String) As String Implements VSProject.GetUniqueFilename
-        Throw NI() : End Function : ReadOnly Property BuildManager As BuildManager Implements VSProject.BuildManager : ReadOnly Property WebReferencesFolder As ProjectItem Implements VSProject.WebReferencesFolder
+        Throw NotImplemented() : End Function : ReadOnly Property BuildManager As BuildManager Implements VSProject.BuildManager : ReadOnly Property WebReferencesFolder As ProjectItem Implements VSProject.WebReferencesFolder
     ReadOnly Property TemplatePath As String Implements VSProject.TemplatePath : Property WorkOffline As Boolean Implements VSProject.WorkOffline : ReadOnly Property [Imports] As [Imports] Implements VSProject.[Imports]
     ReadOnly Property Events As VSProjectEvents Implements VSProject.Events
 End Class
@@ -350,13 +350,13 @@ Public Class clsReferences
         Return m_colReferences.GetEnumerator()
     End Function
     Function Find(bstrIdentity As String) As Reference Implements References.Find
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function Add(bstrPath As String) As Reference Implements References.Add
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddActiveX(bstrTypeLibGuid As String, Optional lMajorVer As Integer = 0, Optional lMinorVer As Integer = 0, Optional lLocaleId As Integer = 0, Optional bstrWrapperTool As String = "") As Reference Implements References.AddActiveX
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
     Function AddProject(pProject As Project) As Reference Implements References.AddProject
-        Throw NI() : End Function
+        Throw NotImplemented() : End Function
 End Class
 
 ''' <summary>A Reference, PackageReference, ProjectReference or COMReference item of the project file.</summary>
@@ -402,9 +402,9 @@ Public Class clsReference
     ReadOnly Property Path As String Implements Reference.Path : ReadOnly Property Version As String Implements Reference.Version : ReadOnly Property MajorVersion As Integer Implements Reference.MajorVersion
     ReadOnly Property MinorVersion As Integer Implements Reference.MinorVersion : ReadOnly Property BuildNumber As Integer Implements Reference.BuildNumber : ReadOnly Property RevisionNumber As Integer Implements Reference.RevisionNumber
     Sub Remove() Implements Reference.Remove
-        Throw NI() : End Sub : ReadOnly Property Unused1 As String Implements Reference.Description, Reference.Culture, Reference.ExtenderCATID, Reference.PublicKeyToken
+        Throw NotImplemented() : End Sub : ReadOnly Property Unused1 As String Implements Reference.Description, Reference.Culture, Reference.ExtenderCATID, Reference.PublicKeyToken
     ReadOnly Property StrongName As Boolean Implements Reference.StrongName : ReadOnly Property SourceProject As Project Implements Reference.SourceProject : Property CopyLocal As Boolean Implements Reference.CopyLocal
     ReadOnly Property Extender(ExtenderName As String) As Object Implements Reference.Extender
         Get
-            Throw NI() : End Get : End Property : ReadOnly Property ExtenderNames As Object Implements Reference.ExtenderNames
+            Throw NotImplemented() : End Get : End Property : ReadOnly Property ExtenderNames As Object Implements Reference.ExtenderNames
 End Class
