@@ -239,7 +239,7 @@ Friend Class clsCommands
     Public cbcPrintWhat As CommandBarControl
     Public cbcRegister As CommandBarControl
 
-    Private g_objDTE As EnvDTE.DTE
+    Private m_objDTE As EnvDTE.DTE
     Private m_OutFile As System.IO.File
     Private m_Writer As System.IO.StreamWriter
     Private m_OutDir As System.IO.Directory
@@ -357,7 +357,7 @@ Friend Class clsCommands
 #Region "Constructor"
     Public Sub New(ByVal objDTE As EnvDTE.DTE)
         MyBase.New()
-        g_objDTE = objDTE
+        m_objDTE = objDTE
     End Sub
 #End Region
 
@@ -371,7 +371,7 @@ Friend Class clsCommands
             ' The toolbar and its buttons are built only once; later calls just make the
             ' existing bar visible.
             If (g_oToolbar Is Nothing) Then
-                g_oToolbar = CType(g_objDTE.CommandBars, CommandBars).Add("VS.NetcodePrint")
+                g_oToolbar = CType(m_objDTE.CommandBars, CommandBars).Add("VS.NetcodePrint")
                 With g_oToolbar
                     ' The docking position is applied before the offsets below, which are
                     ' chosen from the same saved value.

@@ -124,7 +124,7 @@ Friend Module Main
         vpxHTML = 0
         vpxDHTML = 1
         vpxPagedHTML = 2
-        vpxPagedDHMTL = 3
+        vpxPagedDHTML = 3
         vpxRTF = 4
         vpxPDF = 5
     End Enum

@@ -1647,7 +1647,7 @@ Friend Class clsCodeProcessor
                         g_vsPrinter.ExportFile = Main.g_ExportFile
                         g_vsPrinter.NavBar = CType(0, VSPrinter7Lib.NavBarSettings)
 
-                        If g_objOptions.ExportFormat = ExportFormatSettings.vpxPagedDHMTL Then
+                        If g_objOptions.ExportFormat = ExportFormatSettings.vpxPagedDHTML Then
                             ' Test Code for Adding Navigation bar to exported file
                             g_vsPrinter.NavBar = CType(1, VSPrinter7Lib.NavBarSettings)
                             g_vsPrinter.ExportNavBar(0) = "<p style=""background-color:#000099"";>" & _
@@ -2653,7 +2653,7 @@ ExitSub:
         Dim iElementKind As EnvDTE.vsCMElement
         Dim MemberProgressCounter As Long
         Dim sBuff As String
-        Dim EndLine As Long
+        Dim FirstLine As Long
         Dim CodeElementLinesToPrint As Long
         Dim MemberName As EnvDTE.CodeElement
         Dim I As Boolean
@@ -2680,9 +2680,9 @@ ExitSub:
                 ' Do we start from line 1 or from line Start
 
                 If StartFromLine > 0 And CodeElement.StartPoint.Line > 1 Then
-                    EndLine = StartFromLine
+                    FirstLine = StartFromLine
                 Else
-                    EndLine = CodeElement.StartPoint.Line
+                    FirstLine = CodeElement.StartPoint.Line
                 End If
 
                 iElementKind = CodeElement.Kind
@@ -2739,7 +2739,7 @@ ExitSub:
 
 
                         StartFromLine = CodeElement.EndPoint.Line + 1
-                        CodeElementLinesToPrint = CodeElement.EndPoint.Line - EndLine
+                        CodeElementLinesToPrint = CodeElement.EndPoint.Line - FirstLine
                         ' Functions and properties get their own member meter, sized to the lines
                         ' to print. Other elements move the project-item meter on once before
                         ' their lines are counted.
@@ -2751,7 +2751,7 @@ ExitSub:
                             ProjectItemProgressCounter = ProjectItemProgressCounter + 1
                         End If
 
-                        For lngLine = EndLine To CodeElement.EndPoint.Line
+                        For lngLine = FirstLine To CodeElement.EndPoint.Line
                             ' GetLines(n, n + 1) returns line n only, including its line break,
                             ' which NormaliseSourceCode then removes.
                             sBuff = objStart.GetLines(CType(lngLine, Integer), CType(lngLine + 1, Integer))
@@ -3010,7 +3010,7 @@ ExitSub:
         Dim strError As String
         Try
             Main.g_objTrace.SetContext(COMPONENT_NAME, "ViewExportedFile")
-            If g_objOptions.ExportFormat = ExportFormatSettings.vpxDHTML Or g_objOptions.ExportFormat = ExportFormatSettings.vpxPagedDHMTL Then
+            If g_objOptions.ExportFormat = ExportFormatSettings.vpxDHTML Or g_objOptions.ExportFormat = ExportFormatSettings.vpxPagedDHTML Then
                 Dim filePath As String
                 filePath = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(g_ExportFile))
                 fn = System.IO.Path.GetFileNameWithoutExtension(g_ExportFile)
@@ -3375,9 +3375,9 @@ ExitSub:
         Dim dblHdrFontSize As Double
         Dim ProcName As String
         Dim strProjectItemName As String
-        Dim x As Double
-        Dim y As Double
-        Dim Y2 As Double
+        Dim dblColumns As Double
+        Dim dblIndentFirst As Double
+        Dim dblPageBorder As Double
         Dim Because As String
         Dim Header As String
         Dim TextAlign As VSPrinter7Lib.TextAlignSettings
@@ -3385,9 +3385,9 @@ ExitSub:
 
         With g_vsPrinter
             ' Save off data for restoring state after processing Procedure Index group
-            x = .Columns
-            y = .IndentFirst
-            Y2 = CType(.PageBorder, Integer)
+            dblColumns = .Columns
+            dblIndentFirst = .IndentFirst
+            dblPageBorder = CType(.PageBorder, Integer)
             TextAlign = .TextAlign
             dblColumnSpacing = .ColumnSpacing
             dblHdrFontSize = .HdrFontSize
@@ -3425,8 +3425,8 @@ ExitSub:
             Next
 
             ' Restore the printer settings
-            .Columns = CType(x, Short)
-            .IndentFirst = y
+            .Columns = CType(dblColumns, Short)
+            .IndentFirst = dblIndentFirst
             .TextAlign() = TextAlign
             .ColumnSpacing = dblColumnSpacing
             .HdrFontSize = CType(dblHdrFontSize, Single)
@@ -3518,7 +3518,7 @@ ExitSub:
         Dim Properties As EnvDTE.Properties
         Dim rowText As String
         Dim objFontData As clsFont
-        Dim objFont As VSLangProj.Reference
+        Dim objReference As VSLangProj.Reference
         Dim ReferenceType As String
         Dim objProj As VSLangProj.VSProject
 
@@ -3541,8 +3541,8 @@ ExitSub:
 
             objProj = CType(Project.Object, VSLangProj.VSProject)
 
-            For Each objFont In objProj.References
-                Select Case objFont.Type
+            For Each objReference In objProj.References
+                Select Case objReference.Type
                     Case VSLangProj.prjReferenceType.prjReferenceTypeActiveX
                         ReferenceType = "COM"
                     Case VSLangProj.prjReferenceType.prjReferenceTypeAssembly
@@ -3550,7 +3550,7 @@ ExitSub:
                 End Select
 
                 ' The version is shown as major.minor.build.revision.
-                .AddColumns(objFont.Name, String.Format("{0}.{1}.{2}.{3}", objFont.MajorVersion, objFont.MinorVersion, objFont.BuildNumber, objFont.RevisionNumber), objFont.Path, ReferenceType)
+                .AddColumns(objReference.Name, String.Format("{0}.{1}.{2}.{3}", objReference.MajorVersion, objReference.MinorVersion, objReference.BuildNumber, objReference.RevisionNumber), objReference.Path, ReferenceType)
 
 
             Next

@@ -82,7 +82,7 @@ Partial Friend Class frmExport
             End If
 
             rbtnHTMLPlain.Checked = (Main.g_objOptions.ExportFormat = Main.ExportFormatSettings.vpxDHTML)
-            rbtnHTMLPaged.Checked = (Main.g_objOptions.ExportFormat = Main.ExportFormatSettings.vpxPagedDHMTL)
+            rbtnHTMLPaged.Checked = (Main.g_objOptions.ExportFormat = Main.ExportFormatSettings.vpxPagedDHTML)
             rbtnPDF.Checked = (Main.g_objOptions.ExportFormat = Main.ExportFormatSettings.vpxPDF)
             rbtnRtf.Checked = (Main.g_objOptions.ExportFormat = Main.ExportFormatSettings.vpxRTF)
 
@@ -106,7 +106,7 @@ Partial Friend Class frmExport
             Case Main.ExportFormatSettings.vpxDHTML
                 sFileExt = ".html"
 
-            Case Main.ExportFormatSettings.vpxPagedDHMTL
+            Case Main.ExportFormatSettings.vpxPagedDHTML
                 sFileExt = ".html"
 
             Case Main.ExportFormatSettings.vpxRTF
@@ -166,7 +166,7 @@ Partial Friend Class frmExport
             ' method, so the deletion below still runs.
             Me.Close()
 
-            If Main.g_objOptions.ExportFormat = Main.ExportFormatSettings.vpxPagedDHMTL Then
+            If Main.g_objOptions.ExportFormat = Main.ExportFormatSettings.vpxPagedDHTML Then
 
                 Dim sAllExportFiles As String = Main.ParsePath(Main.g_ExportFile, Main.ParseParts.DrvDirFileNameBase)
 
@@ -196,7 +196,7 @@ Partial Friend Class frmExport
         If rbtnHTMLPlain.Checked Then
             GetExportFormat = Main.ExportFormatSettings.vpxDHTML
         ElseIf rbtnHTMLPaged.Checked Then
-            GetExportFormat = Main.ExportFormatSettings.vpxPagedDHMTL
+            GetExportFormat = Main.ExportFormatSettings.vpxPagedDHTML
         ElseIf rbtnRtf.Checked Then
             GetExportFormat = Main.ExportFormatSettings.vpxRTF
         ElseIf rbtnPDF.Checked Then
@@ -226,7 +226,7 @@ Partial Friend Class frmExport
                 Case Main.ExportFormatSettings.vpxDHTML
                     .FilterIndex = 3
 
-                Case Main.ExportFormatSettings.vpxPagedDHMTL
+                Case Main.ExportFormatSettings.vpxPagedDHTML
                     .FilterIndex = 3
 
                 Case Main.ExportFormatSettings.vpxRTF
@@ -279,7 +279,7 @@ Partial Friend Class frmExport
             ElseIf sender Is rbtnHTMLPlain Then
                 Main.g_objOptions.ExportFormat = Main.ExportFormatSettings.vpxDHTML
             ElseIf sender Is rbtnHTMLPaged Then
-                Main.g_objOptions.ExportFormat = Main.ExportFormatSettings.vpxPagedDHMTL
+                Main.g_objOptions.ExportFormat = Main.ExportFormatSettings.vpxPagedDHTML
             End If
 
             Dim sPath As String

@@ -188,7 +188,7 @@ Public Class ctrlDecimal
 
     Event ValueChanged(ByVal Value As Decimal)
 
-    Private Sub NumericUpDown_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles NumericUpDown.Validated
+    Private Sub NumericUpDown_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles NumericUpDown.Validated
 
         ' Raised on every leave that passed validation (reading Value before it would reset the text) or click, even when the value has not changed.
         ' The checked text is the value: Mono may not parse a one-key entry back into Value.
