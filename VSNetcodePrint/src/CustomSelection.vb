@@ -228,16 +228,14 @@ Public Class CustomSelection
 
     Private Sub LoadProjects(ParentNode As TreeNode, Projects As Projects)
         Try
-            Dim n As TreeNode
             Dim Method As String
             Dim p As EnvDTE.Project
 
             g_objTrace.SetContext(COMPONENT_NAME, "LoadProjects")
 
             With trwSolution
-                n = ParentNode
                 For Each p In Projects
-                    LoadProject(n, p)
+                    LoadProject(ParentNode, p)
                     ' Checked between projects so loading can stop early.
                     If g_fCancelPrinting Then Exit For
                 Next
@@ -514,7 +512,7 @@ Public Class CustomSelection
                 s = "ProjectItem: " & i.Name
 
             ElseIf TypeOf n.Tag Is String Then
-                s = CType("String: " & n.Tag, String)
+                s = "String: " & n.Tag
             End If
 
             System.Diagnostics.Debug.WriteLine(s & " " & n.Text)

@@ -275,7 +275,7 @@ Friend Class clsCodeProcessor
 
                 sLine = NormaliseSourceCode(sLine)
 
-                OutputVBStatement(sLine, 0, sLine, False)
+                OutputVBStatement(sLine, EnvDTE.vsCMElement.vsCMElementOther, sLine, False)
             Next lNbr
 
         Catch ex As Exception
@@ -404,7 +404,7 @@ Friend Class clsCodeProcessor
                                 ' For example "End", " " and "If" give "End If", which is stored
                                 ' over the earlier word. This is only tried while the index is 1
                                 ' or 2, near the start of the statement.
-                                strNewToken = CType(vbTokens(CType(lngTokenIndex - 1, Integer)) & vbTokens(CType(lngTokenIndex, Integer)) & strBuffer, String)
+                                strNewToken = vbTokens(CType(lngTokenIndex - 1, Integer)) & vbTokens(CType(lngTokenIndex, Integer)) & strBuffer
                                 If g_objKeywords.isKeyword(strNewToken) Then
                                     vbTokens(CType(lngTokenIndex - 1, Integer)) = strNewToken
                                 Else
@@ -541,7 +541,7 @@ Friend Class clsCodeProcessor
                         End If
 
 
-                    Case Chr(CType(&H22, Short)) ' "
+                    Case Chr(&H22) ' "
                         COMPONENT = "Processing a String"
                         strBuffer = strCurrentToken
                         Do While True
@@ -551,7 +551,7 @@ Friend Class clsCodeProcessor
                                 ' read here. A doubled quote inside a literal therefore ends one
                                 ' token and starts another: "a""b" gives "a" and "b" as two string
                                 ' tokens, each with its quotes.
-                                Case Chr(CType(&H22, Short))
+                                Case Chr(&H22)
                                     strBuffer = strBuffer & strCurrentToken
                                     strCurrentToken = GetNextChar(strLine)
                                     Exit Do
@@ -738,7 +738,7 @@ Friend Class clsCodeProcessor
                 vbTokens = ParseVBStatement(Text)
                 If g_objOptions.IndentSourceCode Then
                     If Not vbTokens Is Nothing Then
-                        m_CurrentIndent = CType(m_objIndent.getIndentation(Text, vbTokens), Double)
+                        m_CurrentIndent = m_objIndent.getIndentation(Text, vbTokens)
                     End If
                 End If
             Else
@@ -931,12 +931,10 @@ Friend Class clsCodeProcessor
                                 strPath = Main.After(strBuffer, "SRC=")
                                 Buffer = Main.Before(strPath, ">")
                                 If Main.StartsWith(Buffer, Chr(&H22)) Then
-                                    strPath = Chr(&H22)
-                                    Buffer = Main.After(Buffer, strPath)
+                                    Buffer = Main.After(Buffer, Chr(&H22))
                                 End If
                                 If Main.EndsWith(Buffer, Chr(&H22)) Then
-                                    strPath = Chr(&H22)
-                                    Buffer = Main.Before(Buffer, strPath)
+                                    Buffer = Main.Before(Buffer, Chr(&H22))
                                 End If
 
                                 If Not (System.IO.File.Exists(Buffer)) Then
@@ -959,7 +957,7 @@ Friend Class clsCodeProcessor
                                 End If
                             End If
 
-                        Case Chr(CType(&H22, Short)) ' Close "
+                        Case Chr(&H22) ' Close "
                             COMPONENT = "Set fonts - Comment"
                             SetFonts("String", fHeader, MemberKind)
 
@@ -1899,9 +1897,9 @@ Friend Class clsCodeProcessor
                         Exit Select
                     End If
 
-                    g_CurrentProjectItem = CType(g_objDTE.ActiveDocument.ProjectItem, EnvDTE.ProjectItem)
-                    g_CurrentProject = CType(g_CurrentProjectItem.ContainingProject, EnvDTE.Project)
-                    g_CurrentSolution = CType(g_CurrentProject.DTE.Solution, EnvDTE.Solution)
+                    g_CurrentProjectItem = g_objDTE.ActiveDocument.ProjectItem
+                    g_CurrentProject = g_CurrentProjectItem.ContainingProject
+                    g_CurrentSolution = g_CurrentProject.DTE.Solution
 
                     m_fPreview.Show()
 
@@ -2241,7 +2239,7 @@ ExitSub:
                 Else
                     .PenColor = Color.Gray
                 End If
-                dY = CType(.CurrentY + 100, Double)
+                dY = .CurrentY + 100
                 .GetMargins()
                 .DrawLine((.X1 + deltaX) + 100, dY, .X2, dY)
                 .CurrentY = .CurrentY + (CType(g_objOptions.Lines.Thickness, Double) / 20) + 100
@@ -2361,7 +2359,7 @@ ExitSub:
                             ' Test for RTF
                             rtb.LoadFile(g_objOptions.CoverSheetFileName, If(Main.EndsWith(g_objOptions.CoverSheetFileName, ".txt"), RichTextBoxStreamType.PlainText, RichTextBoxStreamType.RichText))
 
-                            rtfReplace(rtb, "<Solution Name>", Main.ParsePath(CType(g_CurrentSolution.FullName, String), Main.ParseParts.FileNameBase))
+                            rtfReplace(rtb, "<Solution Name>", Main.ParsePath(g_CurrentSolution.FullName, Main.ParseParts.FileNameBase))
                             rtfReplace(rtb, "<Project Name>", g_CurrentProject.Name)
                             rtfReplace(rtb, "<Project Long Filename>", g_CurrentProject.FullName)
                             rtfReplace(rtb, "<Project Short FileName>", Main.ParsePath(g_CurrentProject.FullName, Main.ParseParts.FileNameBaseExt))
@@ -2439,7 +2437,6 @@ ExitSub:
         Do While fFound
             iStart = ctrl.Find("<", iStart, System.Windows.Forms.RichTextBoxFinds.None)
             If iStart >= 0 Then
-                iStart = iStart
                 iEnd = ctrl.Find(">", iStart + 1, System.Windows.Forms.RichTextBoxFinds.None)
                 If iEnd <= 0 Then
                     fFound = False
@@ -2964,7 +2961,7 @@ ExitSub:
                 getMembers(thisCodeElement)
             End If
             If TypeOf thisCodeElement Is EnvDTE.CodeClass Or TypeOf thisCodeElement Is EnvDTE.CodeNamespace Then
-                Dim member As Object = CType(New CodeElementMember, Object)
+                Dim member As Object = New CodeElementMember
                 With member
                     .MemberName = thisCodeElement.Name
                     .StartLine = thisCodeElement.StartPoint.Line
@@ -3341,7 +3338,7 @@ ExitSub:
 
             lastPageIndexed = CType(lngTemp + 1, Integer)
             ' This ensures there is only a unique reference
-            dblPos = CType(g_vsPrinter.Y2, Double)
+            dblPos = g_vsPrinter.Y2
 
             If g_fCancelPrinting Then
                 Exit Do
@@ -3434,7 +3431,7 @@ ExitSub:
 
             ' Save Last Procedure  Page Processed
             ' This saves off the index processing on multiple items
-            m_LastPageIndexed = CType(.CurrentPage + 1, Integer)
+            m_LastPageIndexed = .CurrentPage + 1
             UpdatePrinterStyles()
 
             m_fPreview.EndProgress(enProgressMeter.pm_INDEX)
@@ -3497,7 +3494,7 @@ ExitSub:
 
             .SetColumns(25, "60", 15)
             .AddColumns("Name", "Value", "Type")
-            Properties = CType(Project.Properties, EnvDTE.Properties)
+            Properties = Project.Properties
             rowText = Project.UniqueName & vbNewLine
 
             For Each objProp In Properties
@@ -3638,7 +3635,7 @@ ExitSub:
         End If
 
         ' Header is only written for RTF export
-        If g_vsPrinter.ExportFormat <> CType(4, VSPrinter7Lib.ExportFormatSettings) Then
+        If g_vsPrinter.ExportFormat <> VSPrinter7Lib.ExportFormatSettings.vpxRTF Then
             Exit Sub
         End If
 

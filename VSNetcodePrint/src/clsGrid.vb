@@ -24,7 +24,7 @@ Friend Class clsGrid
 		m_vsprinter = vsPrinter
 		' Cells are separated by tab and rows by carriage return, matching the strings SetColumns,
 		' SetHeader and AddColumns build.
-		m_vsprinter.TableSep = Chr(9) & Chr(13)   'Tab and carriage return
+		m_vsprinter.TableSep = vbTab & vbCr   'Tab and carriage return
 
 		m_CurrentColumn = 0
 		m_vsprinter.Orientation = VSPrinter7Lib.OrientationSettings.orLandscape

@@ -458,7 +458,7 @@ Friend Class clsOptions
                 PreviewWindowCoordinates = ReadOption(szKey, "PreviewWindowCoordinates", "0,0,400,500")
                 PrintConnections = ReadOption(szKey, "PrintConnections", True)
                 PrintLineNumbers = ReadOption(szKey, "PrintLineNumbers", True)
-                PrintProcedureIndex = ReadOption(szKey, "PrintProcedureIndex", 2)
+                PrintProcedureIndex = ReadOption(szKey, "PrintProcedureIndex", enPrintProcedureIndex.pxa_END_OF_PROJECT)
                 PrintQuality = ReadOption(szKey, "PrintQuality", VSPrinter7Lib.PrintQualitySettings.pqHigh)
                 PrintToc = ReadOption(szKey, "PrintTOC", True)
                 PrintWhat = ReadOption(szKey, "PrintWhat", enPrintWhat.pwCurrentNamespace)
@@ -561,7 +561,7 @@ Friend Class clsOptions
 
                 ' Attached toolbar
                 szKey = "Options/Toolbar"
-                ToolbarPosition = ReadOption(szKey, "Position", 1)
+                ToolbarPosition = ReadOption(szKey, "Position", Microsoft.Office.Core.MsoBarPosition.msoBarTop)
                 ToolbarIndex = ReadOption(szKey, "Index", 2)
                 ToolbarLeft = ReadOption(szKey, "Left", 0)
                 ToolbarTop = ReadOption(szKey, "Top", 25)

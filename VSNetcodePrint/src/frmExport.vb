@@ -205,8 +205,6 @@ Partial Friend Class frmExport
     End Function
 
     Private Sub btnSelectExportFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSelectExportFile.Click
-        Dim sDefaultExt As String
-
         With dlgOpenFile
 
             .InitialDirectory = Main.ParsePath(Main.g_objOptions.ExportPath, Main.ParseParts.DrvDir)
@@ -237,9 +235,7 @@ Partial Friend Class frmExport
 
             End Select
 
-            sDefaultExt = GetFileExt(Me.txtFilename.Text)
-
-            .DefaultExt = sDefaultExt
+            .DefaultExt = GetFileExt(Me.txtFilename.Text)
 
             .FileName = Trim(Me.txtFilename.Text)
             If .ShowDialog() = DialogResult.OK Then

@@ -89,7 +89,6 @@ Public Class frmPreview
             pnlIndexProgress.Visible = False
 
             Dim x() As String
-            Dim i As Integer
 
             ' A comma is appended so that Split always returns an array. A full
             ' "Left,Top,Height,Width" value gives five elements and an empty value gives two, so
@@ -137,8 +136,7 @@ Public Class frmPreview
                 cmbZoom.Enabled = (.ZoomMode = 0)
                 ' FindString matches on a prefix and returns -1 when the saved zoom is not in the
                 ' list, which leaves the combo with no selection.
-                i = cmbZoom.FindString(CStr(g_objOptions.Zoom) & "%")
-                cmbZoom.SelectedIndex = i
+                cmbZoom.SelectedIndex = cmbZoom.FindString(CStr(g_objOptions.Zoom) & "%")
                 ' The zoom mode combo index is used as the ZoomMode value, so the item order
                 ' loaded above must follow the control's mode numbering. Setting the index here
                 ' also runs cmbZoomMode_SelectedIndexChanged.
@@ -259,7 +257,7 @@ Public Class frmPreview
             If (NewPage = "") Then
                 x = CStr(vsPrinter.PreviewPage)
             Else
-                x = NewPage.ToString
+                x = NewPage
             End If
             x = x & " of " & vsPrinter.PageCount.ToString
             PageCount = x

@@ -73,7 +73,7 @@ Public Class ctrlDecimal
             ' so the next keystroke replaces it.
             e.Cancel = True
             Me.NumericUpDown.Select(0, Me.NumericUpDown.Text.Length)
-            Me.ErrorProvider.SetError(Me.NumericUpDown, ex.Message.ToString())
+            Me.ErrorProvider.SetError(Me.NumericUpDown, ex.Message)
         End Try
 
     End Sub
