@@ -112,7 +112,7 @@ Namespace AxVSPrinter7Lib
         Public Property PaperSize As VSPrinter7Lib.PaperSizeSettings = VSPrinter7Lib.PaperSizeSettings.pprLetter
         Public Property Orientation As VSPrinter7Lib.OrientationSettings = VSPrinter7Lib.OrientationSettings.orPortrait
         Public Property PageBorder As VSPrinter7Lib.PageBorderSettings = VSPrinter7Lib.PageBorderSettings.pbNone
-        Public Property Navigation As VSPrinter7Lib.NavigationSettings = CType(7, VSPrinter7Lib.NavigationSettings)
+        Public Property Navigation As VSPrinter7Lib.NavigationSettings = VSPrinter7Lib.NavigationSettings.navMouse Or VSPrinter7Lib.NavigationSettings.navKeys Or VSPrinter7Lib.NavigationSettings.navWheel
         Public Property NavBar As VSPrinter7Lib.NavBarSettings
         Public Property ExportFile As String = ""
         Public Property ExportFormat As VSPrinter7Lib.ExportFormatSettings
@@ -413,7 +413,7 @@ Namespace AxVSPrinter7Lib
 
         Private Sub ExportNow(ByVal sFile As String)
             Try
-                ExportDocument(m_oDoc, sFile, ExportFormat, If(NavBar <> 0, m_asNavBar(0), ""), If(NavBar <> 0, m_asNavBar(1), ""))
+                ExportDocument(m_oDoc, sFile, ExportFormat, If(NavBar <> VSPrinter7Lib.NavBarSettings.nbNone, m_asNavBar(0), ""), If(NavBar <> VSPrinter7Lib.NavBarSettings.nbNone, m_asNavBar(1), ""))
                 m_sExported = sFile
             Catch ex As Exception
                 RaiseError(ERROR_EXPORT)
@@ -831,7 +831,7 @@ Namespace AxVSPrinter7Lib
             oPage = m_oDoc.Pages(intFirst)
             Select Case m_iZoomMode
                 Case VSPrinter7Lib.ZoomModeSettings.zmPercentage, VSPrinter7Lib.ZoomModeSettings.zmPageWidth
-                    dblScale = If(m_iZoomMode = 0, m_dblZoom / 100 * SCREEN_DPI / 1440, dblWidth / oPage.Width)
+                    dblScale = If(m_iZoomMode = VSPrinter7Lib.ZoomModeSettings.zmPercentage, m_dblZoom / 100 * SCREEN_DPI / 1440, dblWidth / oPage.Width)
                     colLayout.Add(New Double() {intFirst, Math.Max(PREVIEW_GAP, (ClientSize.Width - oPage.Width * dblScale) / 2) + AutoScrollPosition.X, PREVIEW_GAP + AutoScrollPosition.Y, dblScale, dblScale})
                 Case VSPrinter7Lib.ZoomModeSettings.zmStretch
                     colLayout.Add(New Double() {intFirst, PREVIEW_GAP, PREVIEW_GAP, dblWidth / oPage.Width, dblHeight / oPage.Height})
@@ -859,8 +859,8 @@ Namespace AxVSPrinter7Lib
             Dim oPage As clsPage, dblScale As Double
             If m_oDoc.Pages.Count > 0 And (m_iZoomMode = VSPrinter7Lib.ZoomModeSettings.zmPercentage Or m_iZoomMode = VSPrinter7Lib.ZoomModeSettings.zmPageWidth) Then
                 oPage = m_oDoc.Pages(Math.Max(1, Math.Min(m_intPreviewPage, m_oDoc.Pages.Count)) - 1)
-                dblScale = If(m_iZoomMode = 0, m_dblZoom / 100 * SCREEN_DPI / 1440, (ClientSize.Width - 2 * PREVIEW_GAP) / oPage.Width)
-                AutoScrollMinSize = New Size(If(m_iZoomMode = 0, CInt(oPage.Width * dblScale) + 2 * PREVIEW_GAP, 0), CInt(oPage.Height * dblScale) + 2 * PREVIEW_GAP)
+                dblScale = If(m_iZoomMode = VSPrinter7Lib.ZoomModeSettings.zmPercentage, m_dblZoom / 100 * SCREEN_DPI / 1440, (ClientSize.Width - 2 * PREVIEW_GAP) / oPage.Width)
+                AutoScrollMinSize = New Size(If(m_iZoomMode = VSPrinter7Lib.ZoomModeSettings.zmPercentage, CInt(oPage.Width * dblScale) + 2 * PREVIEW_GAP, 0), CInt(oPage.Height * dblScale) + 2 * PREVIEW_GAP)
             Else
                 AutoScrollMinSize = Size.Empty
             End If

@@ -147,10 +147,10 @@ Namespace AxVSPrinter7Lib
 
         Friend Sub ExportDocument(ByVal oDoc As clsDocument, ByVal sFile As String, ByVal iFormat As Integer, ByVal sNavTop As String, ByVal sNavBottom As String)
             Dim sBase As String, sExt As String, lngPage As Integer
-            Dim fPositioned As Boolean = (iFormat = 1 Or iFormat = 3)
-            If iFormat = 4 Then
+            Dim fPositioned As Boolean = (iFormat = VSPrinter7Lib.ExportFormatSettings.vpxDHTML Or iFormat = VSPrinter7Lib.ExportFormatSettings.vpxPagedDHTML)
+            If iFormat = VSPrinter7Lib.ExportFormatSettings.vpxRTF Then
                 File.WriteAllText(sFile, ExportRtf(oDoc), Encoding.ASCII)
-            ElseIf iFormat = 2 Or iFormat = 3 Then
+            ElseIf iFormat = VSPrinter7Lib.ExportFormatSettings.vpxPagedHTML Or iFormat = VSPrinter7Lib.ExportFormatSettings.vpxPagedDHTML Then
                 sExt = Path.GetExtension(sFile) : sBase = sFile.Substring(0, sFile.Length - sExt.Length)
                 For lngPage = 1 To oDoc.Pages.Count
                     Dim colLinks As List(Of String) = (New List(Of Integer) From {1, Math.Max(1, lngPage - 1), Math.Min(oDoc.Pages.Count, lngPage + 1), oDoc.Pages.Count}).ConvertAll(Function(n) " href=""" & sBase.Substring(sBase.LastIndexOfAny({"/"c, "\"c}) + 1) & n & sExt & """")
