@@ -60,10 +60,10 @@ Public Class ExportTests
 
     ''' <summary>The saved format (PDF 5, RTF 4, HTML 1, paged HTML 3) is kept for its disabled button; each has its own writer.</summary>
     <Theory>
-    <InlineData(5, "code.pdf", "%PDF")>
-    <InlineData(4, "code.rtf", "{\rtf")>
-    <InlineData(1, "code.html", "<!DOCTYPE html>")>
-    <InlineData(3, "code1.html", "<!DOCTYPE html>")>
+    <InlineData(ExportFormatSettings.vpxPDF, "code.pdf", "%PDF")>
+    <InlineData(ExportFormatSettings.vpxRTF, "code.rtf", "{\rtf")>
+    <InlineData(ExportFormatSettings.vpxDHTML, "code.html", "<!DOCTYPE html>")>
+    <InlineData(ExportFormatSettings.vpxPagedDHTML, "code1.html", "<!DOCTYPE html>")>
     Public Sub ExportWritesTheFileInTheChosenFormat(ByVal intFormat As Integer, ByVal sWritten As String, ByVal sStart As String)
         Dim sFolder As String = NewFolder()
         Try

@@ -217,14 +217,14 @@ Public Class OutputTests
                 Assert.Equal(50.0, g_objOptions.Zoom)
                 .cmbZoomMode.SelectedIndex = 5
                 Assert.False(.cmbZoom.Enabled)
-                Assert.Equal(5, CInt(oPrinter.ZoomMode))
+                Assert.Equal(VSPrinter7Lib.ZoomModeSettings.zmStretch, oPrinter.ZoomMode)
                 .cmdTwoPages.PerformClick()
-                Assert.Equal(2, CInt(oPrinter.ZoomMode))
+                Assert.Equal(VSPrinter7Lib.ZoomModeSettings.zmTwoPages, oPrinter.ZoomMode)
                 .cmdFullPage.PerformClick()
-                Assert.Equal(3, CInt(oPrinter.ZoomMode))
+                Assert.Equal(VSPrinter7Lib.ZoomModeSettings.zmWholePage, oPrinter.ZoomMode)
                 .cmdActualPage.PerformClick()
-                Assert.Equal(4, CInt(oPrinter.ZoomMode))
-                Assert.Equal(4, CInt(g_objOptions.ZoomMode))
+                Assert.Equal(VSPrinter7Lib.ZoomModeSettings.zmPageWidth, oPrinter.ZoomMode)
+                Assert.Equal(VSPrinter7Lib.ZoomModeSettings.zmPageWidth, g_objOptions.ZoomMode)
                 ' A click on the page zooms in by a quarter and switches to percentage.
                 Dim dblShown As Double = oPrinter.Zoom
                 GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oPrinter, {New MouseEventArgs(MouseButtons.Left, 1, 50, 50, 0)})

@@ -1,4 +1,4 @@
-''' <summary>The ctrlDecimal jobs, through the control on a shown form, as a user would type.</summary>
+''' <summary>What ctrlDecimal does, through the control on a shown form, as a user would type.</summary>
 Public Class ctrlDecimalTests
     Implements IDisposable
 
