@@ -1098,8 +1098,8 @@ Friend Class clsCodeProcessor
         ' full line is written one character at a time so it can break anywhere.
         Dim COMPONENT As String
 
-        Dim X1 As Long
-        Dim X2 As Long
+        Dim lngLineWidth As Long
+        Dim lngSpaceLeft As Long
         Dim iLoop As Long
         Dim fBold As Boolean
         Dim fItalic As Boolean
@@ -1119,11 +1119,11 @@ Friend Class clsCodeProcessor
 
             With g_vsPrinter
                 .GetMargins()
-                ' X1 is the width of a full line less the line-number column. X2 is the space left
-                ' on the current line.
-                X1 = CType(.X2 - .X1 - m_LineNumberMargin, Long)
-                X2 = CType(.X2 - .CurrentX, Long)
-                If getTextWidth(Text) > X2 Then
+                ' lngLineWidth is the width of a full line less the line-number column.
+                ' lngSpaceLeft is the space left on the current line.
+                lngLineWidth = CType(.X2 - .X1 - m_LineNumberMargin, Long)
+                lngSpaceLeft = CType(.X2 - .CurrentX, Long)
+                If getTextWidth(Text) > lngSpaceLeft Then
                     ' Save off Current Font information
                     fBold = .FontBold
                     fItalic = .FontItalic
@@ -1131,7 +1131,7 @@ Friend Class clsCodeProcessor
                     lngSize = CType(.FontSize, Long)
                     ObjColor = .TextColor
 
-                    If getTextWidth(Text) >= X1 Then
+                    If getTextWidth(Text) >= lngLineWidth Then
                         For iLoop = 1 To Len(Text)
                             DrawText(Mid$(Text, CType(iLoop, Integer), 1))
                         Next iLoop
